@@ -12,7 +12,7 @@ Public Class SettingsFromCU
     ''' </summary>
     Sub New()
         MyBase.New()
-        Me.Source = SourceFromWhere.HKCU
+        Me.Source = Locs.HKCU
         Me.Name = HKCU
         If SetCol.Contains(Me.Name) = True Then
             Debug.Print("Duplicate")
@@ -36,7 +36,7 @@ Public Class SettingsFromFILE
     Public FileLocation As String
     Sub New(Optional ByVal strFileLoc As String = "")
         MyBase.New()
-        Me.Source = SourceFromWhere.FromFILE
+        Me.Source = Locs.FILE
         ' With no path, the object keeps only its source, gets no name and is never added to
         ' SetCol.
         If strFileLoc = "" Then
@@ -256,7 +256,7 @@ Public Class SettingsFromFILE
                 Dim vMeTemp As SettingsBase = CType(nd.Tag, SettingsBase)
             ' Return leaves the whole call, so once a file- or database-sourced node is met, the
             ' remaining nodes of nColl and this node's children are not visited.
-            If vMeTemp.Source = SourceFromWhere.FromFILE Or vMeTemp.Source = SourceFromWhere.FromDB Then
+            If vMeTemp.Source = Locs.FILE Or vMeTemp.Source = Locs.FromDB Then
                 Return
             Else
                 Dim vReg As RegistryKey

@@ -72,6 +72,7 @@ Public Class SettingsBase
         USERCONFIG
         HKCUCERNER
         HKLMCERNER
+        FromDB
     End Enum
 
     Public KeyRoot As RegistryKey
@@ -89,6 +90,7 @@ Public Class SettingsBase
     ''' False.
     ''' </summary>
     Public BackupPath As String
+    Public Found As Boolean = False
     ''' <summary>
     ''' Set by LoadSettings and required by BackupToFile, which returns False while it is Nothing.
     ''' </summary>
