@@ -17,6 +17,6 @@ fi
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 status=0
 for t in */tests/bin/Debug/net48/*.Tests.dll; do
-    mono "$runner" "$t" -parallel none -noshadow || status=1
+    timeout 1200 mono "$runner" "$t" -parallel none -noshadow || status=1
 done
 exit $status

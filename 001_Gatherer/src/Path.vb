@@ -309,7 +309,7 @@ Public Class Path
             str32 = System.Environment.GetEnvironmentVariable("PROGRAMFILES")
             If str32 <> "" Then Return str32
 
-            str32 = CStr(System.Environment.SpecialFolder.ProgramFiles)
+            str32 = System.Environment.GetFolderPath(System.Environment.SpecialFolder.ProgramFiles)
             If str32 <> "" Then Return str32
 
         Catch ex As Exception

@@ -14,9 +14,9 @@ Public Class SettingsFromINI
 
   Public FileLocation As String
 
-  Public Declare Auto Function GetPrivateProfileString Lib "kernel32" (ByVal lpAppName As String, _
-      ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As StringBuilder, _
-      ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+  Public Declare Auto Function GetPrivateProfileString Lib "kernel32" (<MarshalAs(UnmanagedType.LPTStr)> ByVal lpAppName As String, _
+      <MarshalAs(UnmanagedType.LPTStr)> ByVal lpKeyName As String, <MarshalAs(UnmanagedType.LPTStr)> ByVal lpDefault As String, ByVal lpReturnedString As StringBuilder, _
+      ByVal nSize As Integer, <MarshalAs(UnmanagedType.LPTStr)> ByVal lpFileName As String) As Integer
 
   ''' <summary>
   ''' Reads one key from one section; returns empty when the path is blank or the API copies zero
@@ -26,7 +26,7 @@ Public Class SettingsFromINI
           ByVal sKeyName As String, ByVal sDefValue As String, _
           ByVal sIniFile As String) As String
 
-    Dim sRet As New System.Text.StringBuilder
+    Dim sRet As New System.Text.StringBuilder(4096)
     Dim lRet As Long
     Dim lSize As Long
     If Trim(sIniFile) = "" Then Return ""

@@ -66,7 +66,7 @@ Public Class ErrorLog
             If AppName = "" Then
                 AppName = ToString()
             End If
-            sFullPath = Microsoft.Win32.Registry.CurrentUser.GetValue("Software\ " & AppName & "\ErrorLogPath")
+            sFullPath = Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\" & AppName, "ErrorLogPath", "")
             If sFullPath = "" Then
                 sFullPath = Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData)
                 If Not System.IO.Directory.Exists(sFullPath & "\" & AppName) Then

@@ -722,7 +722,7 @@ Public Class SettingsBase
                 sPath = IO.Path.GetDirectoryName(sFullPath)
             Else
                 Debug.Print("Got a folder or something else")
-                sPath = IO.Path.GetDirectoryName(sFullPath)
+                sPath = sFullPath
             End If
             ' sFile starts as Nothing and stays so on the folder branch, and Nothing = "" is True
             ' in VB, so Name becomes the file name.
@@ -744,6 +744,7 @@ Public Class SettingsBase
                         Return False
                 End Select
             End If
+            sFullPath = IO.Path.Combine(sPath, sFile)
             Debug.Print("Filename: " & sFile)
             Debug.Print("Folder path: " & sPath)
             If IO.Directory.Exists(sPath) Then

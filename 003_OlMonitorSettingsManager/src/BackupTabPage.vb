@@ -64,10 +64,10 @@ Public Class BackupTabPage
             oNode = nNode.Parent
             If oNode Is Nothing Then
             Else
-                ' A root such as "C:\" already holds a backslash after its first character, so no
+                ' A root such as "C:\" (or "/") already ends in the folder separator, so no
                 ' separator is added. For example, for node "Bob" under "Users" under "C:\", this
                 ' step gives "Users\Bob" and the loop then gives "C:\Users\Bob".
-                If oNode.Text.IndexOf("\") > 0 Then
+                If oNode.Text.EndsWith(IO.Path.DirectorySeparatorChar) Then
                     fFileName = oNode.Text + fFileName
                 Else
                     fFileName = oNode.Text + "\" + fFileName
@@ -78,7 +78,7 @@ Public Class BackupTabPage
                 While Not oNode Is Nothing
                     oNode = oNode.Parent
                     If oNode Is Nothing Then Exit While
-                    If oNode.Text.IndexOf("\") > 0 Then
+                    If oNode.Text.EndsWith(IO.Path.DirectorySeparatorChar) Then
                         fFileName = oNode.Text + fFileName
                     Else
                         fFileName = oNode.Text + "\" + fFileName
@@ -384,7 +384,7 @@ Public Class BackupTabPage
                 If setter.Backup = True Then
                     Debug.Print("Backup " + setter.Name + " to: " + setter.BackupPath)
                     Select Case setter.Source
-                        Case SettingsBase.SettingType.Ini
+                        Case SettingsBase.Locs.INI
                             setter.BackupToFile(setter.BackupPath, SettingsBase.FileType.Ini)
                         Case Else
                             setter.BackupToFile(setter.BackupPath, SettingsBase.FileType.Reg)

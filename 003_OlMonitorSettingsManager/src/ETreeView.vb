@@ -301,7 +301,7 @@ Public Class ETreeView
                 End If
 
                 'collect the drive and path
-                If pNode.Text.IndexOf("\") > 0 Then
+                If pNode.Text.EndsWith(IO.Path.DirectorySeparatorChar) Then
                     sPathAgg = pNode.Text & sPathAgg
                 Else
                     sPathAgg = pNode.Text & "\" & sPathAgg
@@ -313,7 +313,7 @@ Public Class ETreeView
                     pNode = pNode.Parent
                     If pNode Is Nothing Then
                     Else
-                        If pNode.Text.IndexOf("\") > 0 Then
+                        If pNode.Text.EndsWith(IO.Path.DirectorySeparatorChar) Then
                             sPathAgg = pNode.Text & sPathAgg
                         Else
                             sPathAgg = pNode.Text & "\" & sPathAgg

@@ -18,9 +18,9 @@ Module INIAccess
 
     Private Declare Auto Function WritePrivateProfileString _
     Lib "kernel32" Alias "WritePrivateProfileStringW" _
-    (ByVal lpApplicationName As String, _
-    ByVal lpKeyName As String, ByVal lpString As String, _
-    ByVal lpFileName As String) As Int32
+    (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpApplicationName As String, _
+    <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpKeyName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpString As String, _
+    <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpFileName As String) As Int32
 
     ''' <summary>
     ''' Declared Unicode so the preallocated buffer string is handed to the wide API, which fills it
@@ -28,9 +28,9 @@ Module INIAccess
     ''' </summary>
     Private Declare Unicode Function GetPrivateProfileString Lib "kernel32" _
         Alias "GetPrivateProfileStringW" _
-    (ByVal lpApplicationName As String, ByVal lpKeyName As String, _
-    ByVal lpDefault As String, ByVal lpReturnedString As String, _
-    ByVal nSize As Int32, ByVal lpFileName As String) As Int32
+    (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpApplicationName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpKeyName As String, _
+    <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpDefault As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpReturnedString As String, _
+    ByVal nSize As Int32, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPWStr)> ByVal lpFileName As String) As Int32
 
 #End Region
 

@@ -310,9 +310,9 @@ Public Class OlMonitorSettingsManager
     ''' </summary>
     Private Sub OverWriteSettingsWithFile(ByVal sFileName As String, Optional ByVal sLiveDestination As String = Nothing)
         Try
-            Dim sBackupName As String = SettingsFromINI.SIGetINIFileLoc
+            Dim sBackupName As String = SettingsFromINI.GetINIFileLoc
             ' A given destination replaces the default only if its parent folder exists; otherwise
-            ' the location from SettingsFromINI.SIGetINIFileLoc is kept without notice.
+            ' the location from SettingsFromINI.GetINIFileLoc is kept without notice.
             If (sLiveDestination.Trim <> Nothing) Then
                 If IO.Directory.Exists(IO.Path.GetDirectoryName(sLiveDestination)) Then
                     sBackupName = sLiveDestination
@@ -890,7 +890,7 @@ Public Class OlMonitorSettingsManager
                 Dim bFound As Boolean = False
                 For Each setf In Settings
                     Debug.Print(setf.Name)
-                    If tb1.TabPages(tb1.SelectedIndex).ToString.Contains(setf.Name) Then
+                    If tb1.TabPages(tb1.SelectedIndex).ToolTipText.Contains(setf.Name) Then
                         bFound = True
                         Exit For
                     End If

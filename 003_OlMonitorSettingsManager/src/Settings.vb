@@ -1,11 +1,11 @@
 ''' <summary>
-''' A settings location whose Source defaults to VolSettings.HKCU and whose Name is HKCU;
+''' A settings location whose Source defaults to Locs.HKCU and whose Name is HKCU;
 ''' constructing one also registers it in the shared SetCol.
 ''' </summary>
 Public Class SettingsFromCU
     Inherits SettingsBase
     Public Sub New()
-        Source = VolSettings.HKCU 'default
+        Source = Locs.HKCU 'default
         Name = HKCU
         ' If SetCol.Contains reports Name, the object is left out and only a debug line is
         ' printed. Otherwise Me is appended with no key or position, and clbCopyKey_MouseUp later
@@ -19,6 +19,17 @@ Public Class SettingsFromCU
     End Sub
 
 
+End Class
+
+Public Class SettingsFromLM : Inherits SettingsBase
+    'Settings from the local machine's registry branch
+
+    Public Sub New()
+        MyBase.New()
+        Source = SettingsBase.Locs.HKLM
+        Name = HKLM
+        MyBase.SetCol.Add(Me)
+    End Sub
 End Class
 
 ''' <summary>

@@ -240,8 +240,8 @@ Public Class SettingsFromFILE
                             ' the name of the node (used to reference it when we reload ) is the current node with the PREVIOUS node
                             ' this should be a simple way to indicate which node we want to update (if you change a child and the parent, you can at least know what parent & child its part of)
                             ndTmp.Name = ndCurrentRoot.Text & "\" & ndTmp.Text
-                            'the selected image key is the current root's tooltip (used to reference it via its root key)
-                            ndTmp.SelectedImageKey = ndCurrentRoot.ToolTipText
+                            'the selected image key is the current root's key path, its text (used to reference it via its root key)
+                            ndTmp.SelectedImageKey = ndCurrentRoot.Text
                             'add the node to the current root
                             ndCurrentRoot.Nodes.Add(ndTmp)
                         End If

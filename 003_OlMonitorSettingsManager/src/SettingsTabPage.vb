@@ -240,7 +240,7 @@ Public Class SettingsTabPage
             Dim sb As SettingsBase
             sb = mTbp.Tag
             ' The search starts at index 1 and removes only the first entry whose Name matches.
-            For I As Integer = 1 To SettingsBase.SetCol.Count - 1
+            For I As Integer = 1 To SettingsBase.SetCol.Count
                 Dim sB2 As SettingsBase
                 sB2 = SettingsBase.SetCol(I)
                 If sB2.Name = sb.Name Then
@@ -248,6 +248,7 @@ Public Class SettingsTabPage
                     Exit For
                 End If
             Next
+            mForm.Settings.Remove(sb)
             sb = Nothing
             ' Disposing the page removes it from its TabControl.
             mTbp.Dispose()

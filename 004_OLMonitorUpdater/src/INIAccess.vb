@@ -10,14 +10,14 @@ Imports System.Runtime.InteropServices
 ''' </summary>
 Module INIAccess
 
-    Private Declare Auto Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringW" (ByVal lpApplicationName _
-            As String, ByVal lpKeyName As String, ByVal lpString As String, _
-            ByVal lpFileName As String) As Integer
+    Private Declare Auto Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringW" (<MarshalAs(UnmanagedType.LPWStr)> ByVal lpApplicationName _
+            As String, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpKeyName As String, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpString As String, _
+            <MarshalAs(UnmanagedType.LPWStr)> ByVal lpFileName As String) As Integer
 
-    Private Declare Unicode Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringW" (ByVal lpApplicationName _
-            As String, ByVal lpKeyName As String, ByVal lpDefault As String, _
-            ByVal lpReturnedString As String, ByVal nSize As Integer, _
-            ByVal lpFileName As String) As Integer
+    Private Declare Unicode Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringW" (<MarshalAs(UnmanagedType.LPWStr)> ByVal lpApplicationName _
+            As String, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpKeyName As String, <MarshalAs(UnmanagedType.LPWStr)> ByVal lpDefault As String, _
+            <MarshalAs(UnmanagedType.LPWStr)> ByVal lpReturnedString As String, ByVal nSize As Integer, _
+            <MarshalAs(UnmanagedType.LPWStr)> ByVal lpFileName As String) As Integer
 
     Public Event INIError(ByVal sMsg As String, ByRef ex As Exception)
     Public Event INIAlert(ByVal sMsg As String)

@@ -10,7 +10,7 @@ Public Class SettingsFromINI : Inherits SettingsBase
     ''' <summary>
     ''' Reads an entry from an ini file
     ''' </summary>
-    Public Declare Auto Function GetPrivateProfileString Lib "kernel32" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As StringBuilder, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    Public Declare Auto Function GetPrivateProfileString Lib "kernel32" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPTStr)> ByVal lpAppName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPTStr)> ByVal lpKeyName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPTStr)> ByVal lpDefault As String, ByVal lpReturnedString As StringBuilder, ByVal nSize As Integer, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPTStr)> ByVal lpFileName As String) As Integer
 
     Public Event SFIError(ByVal sMsg As String, ByRef ex As Exception)
     Public Shared Event SSFIError(ByVal sMsg As String, ByRef ex As Exception)
@@ -31,7 +31,7 @@ Public Class SettingsFromINI : Inherits SettingsBase
         ' Source is set before the file check, so an instance whose file is missing keeps the
         ' INI source but is never added to SetCol, and its FileLocation stays Nothing.
         Try
-            Source = SettingsBase.SettingsS.INIFile
+            Source = SettingsBase.Locs.INI
 
             ' An empty argument makes the instance read the default INI path from
             ' SIGetINIFileLoc.
@@ -111,7 +111,7 @@ Public Class SettingsFromINI : Inherits SettingsBase
         Try
             If Trim(sIniFile) = "" Then Return ""
             Dim res As Long
-            Dim strData As New StringBuilder
+            Dim strData As New StringBuilder(4096)
             Dim lSize As Long
             ' The buffer is presized to 4096 characters and that size is passed as nSize, so
             ' longer values come back truncated.
@@ -350,8 +350,8 @@ Public Class SettingsFromINI : Inherits SettingsBase
                     ' Exit Sub leaves the whole loop, so meeting a registry-tagged node also
                     ' stops the remaining siblings in this collection and their subtrees from
                     ' being written.
-                    If st.Source = SettingsBase.SettingsS.RegUser _
-                            Or st.Source = SettingsBase.SettingsS.RegGroup Then
+                    If st.Source = SettingsBase.Locs.HKCU _
+                            Or st.Source = SettingsBase.Locs.HKLM Then
                         'This sub does not write to the registry
                         Exit Sub
                     End If
@@ -634,7 +634,7 @@ Public Class SettingsFromCU : Inherits SettingsBase
 
     Public Sub New()
         MyBase.New()
-        Source = SettingsBase.SettingsS.RegUser
+        Source = SettingsBase.Locs.HKCU
         Name = HKCU
         ' The instance is added only when SetCol.Contains reports the name as absent.
         If SetCol.Contains(Name) Then
@@ -655,7 +655,7 @@ Public Class SettingsFromLM : Inherits SettingsBase
 
     Public Sub New()
         MyBase.New()
-        Source = SettingsBase.SettingsS.RegGroup
+        Source = SettingsBase.Locs.HKLM
         Name = HKLM
         MyBase.SetCol.Add(Me)
     End Sub
