@@ -1,0 +1,350 @@
+Imports System.IO
+Imports System.Reflection
+Imports Talrovan
+
+''' <summary>
+''' One test per job of the Settings Manager, each driving the main window's own controls on settings
+''' set up here in both registry hives, in an OlMon.ini under a temporary common documents folder and
+''' in .reg/.ini backup files; everything made is removed again in Dispose.
+''' </summary>
+Public Class SettingsManagerTests
+    Implements IDisposable
+
+    Private Const KeyPath As String = "Software\BasicScript Program Settings"
+    Private ReadOnly sRoot As String = Path.Combine(Path.GetTempPath(), "osm" & Guid.NewGuid.ToString("N").Substring(0, 8))
+    Private ReadOnly sIni As String = sRoot & "/docs/OlMonitor/OlMon.ini"
+    Private ReadOnly bHadKey(1) As Boolean
+    Private ReadOnly dlg As New DialogCloser
+    Private F As OlMonitorSettingsManager
+
+    Public Sub New()
+        Directory.CreateDirectory(sRoot & "/docs/OlMonitor")
+        Environment.SetEnvironmentVariable("OLMON_COMMON_DOCUMENTS", sRoot & "/docs")
+        SettingsBase.SetCol.Clear()
+        SettingsPanel.sColl.Clear()
+        Dim hives() As RegistryKey = {Registry.CurrentUser, Registry.LocalMachine}
+        For i As Integer = 0 To 1
+            bHadKey(i) = hives(i).OpenSubKey(KeyPath) IsNot Nothing
+            hives(i).CreateSubKey(KeyPath & "\OlMonitor\Options").SetValue("Color", If(i = 0, "Blue", "Red"))
+        Next
+        Registry.CurrentUser.CreateSubKey(KeyPath & "\OlMonitor\Extra").SetValue("Size", "10")
+        WriteFile(sIni, "[HKCUOlMonitorOptions]", "Color=White", "[HKLMOlMonitorOptions]", "Color=Black")
+        WriteFile(sRoot & "/backup.reg", "Windows Registry Editor Version 5.00", "",
+                  "[HKEY_CURRENT_USER\Software\BasicScript Program Settings\OlMonitor]", """Root""=""C:\\OlMon""", "",
+                  "[HKEY_CURRENT_USER\Software\BasicScript Program Settings\OlMonitor\Options]", """Color""=""Green""")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If F IsNot Nothing AndAlso Not F.IsDisposed Then F.Close() : F.Dispose()
+        dlg.Dispose()
+        Dim hives() As RegistryKey = {Registry.CurrentUser, Registry.LocalMachine}
+        For i As Integer = 0 To 1
+            hives(i).DeleteSubKeyTree(If(bHadKey(i), KeyPath & "\OlMonitor", KeyPath), False)
+        Next
+        Settings.LastPath = "" : Settings.PathHistory = "" : Settings.Save()
+        Directory.Delete(sRoot, True)
+    End Sub
+
+#Region "Helpers"
+    Private ReadOnly Property Settings As OlMonitor_Settings_Manager.My.MySettings
+        Get
+            Return OlMonitor_Settings_Manager.My.MySettings.Default
+        End Get
+    End Property
+
+    Private Shared Sub WriteFile(ByVal sFile As String, ByVal ParamArray lines() As String)
+        File.WriteAllLines(sFile, lines)
+    End Sub
+
+    Private Sub Open()
+        F = OlMonitor_Settings_Manager.My.MyProject.Forms.OlMonitorSettingsManager
+        F.fd1.InitialDirectory = sRoot
+        F.Show()
+        Application.DoEvents()
+    End Sub
+
+    Private Function TabTexts() As String
+        Return String.Join(",", F.tb1.TabPages.Cast(Of TabPage).Select(Function(t) t.Text))
+    End Function
+
+    Private Function GetTab(ByVal sText As String) As TabPage
+        Return F.tb1.TabPages.Cast(Of TabPage).First(Function(t) t.Text = sText)
+    End Function
+
+    Private Shared Function FindLeaf(ByVal nodes As TreeNodeCollection, ByVal sText As String, ByVal sParentEnd As String) As TreeNode
+        For Each n As TreeNode In nodes
+            If n.Text = sText AndAlso n.Parent.Text.ToLower.EndsWith(sParentEnd) Then Return n
+            Dim found As TreeNode = FindLeaf(n.Nodes, sText, sParentEnd)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>Selects the tab and, in its tree, the value node sText below a key ending in sParentEnd.</summary>
+    Private Function SelectValue(ByVal sTab As String, ByVal sText As String, Optional ByVal sParentEnd As String = "options") As TreeNode
+        Dim tp As TabPage = GetTab(sTab)
+        F.tb1.SelectedTab = tp
+        Dim tree As TreeView = CType(tp.Tag, SettingsBase).Tree
+        tree.SelectedNode = FindLeaf(tree.Nodes, sText, sParentEnd)
+        Application.DoEvents()
+        Return tree.SelectedNode
+    End Function
+
+    ''' <summary>Picks the value row of the selected setting, which opens the Edit/Copy panel.</summary>
+    Private Function PickValueRow(ByVal sTab As String) As SettingsPanel
+        Dim lv As ListView = CType(GetTab(sTab).Tag, SettingsBase).LV
+        lv.Items(0).Selected = True
+        Application.DoEvents()
+        Return SettingsPanel.sColl.Last
+    End Function
+
+    Private Sub EditValue(ByVal sTab As String, ByVal sText As String, ByVal sNew As String)
+        SelectValue(sTab, sText)
+        PickValueRow(sTab).cmdLvEdit.PerformClick()
+        Dim item As ListViewItem = F.selectedLvItem
+        Dim ic As Object = GetType(ListView).GetField("item_control", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(item.ListView)
+        CType(ic.GetType.GetField("edit_text_box", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(ic), TextBox).Text = sNew
+        ic.GetType.GetMethod("EndEdit", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(ic, {item})
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Sub RaiseMouseUp(ByVal c As Control)
+        GetType(Control).GetMethod("OnMouseUp", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(c, {New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)})
+    End Sub
+
+    ''' <summary>Runs the program's own start (Main through My.Application) with these arguments.</summary>
+    Private Sub RunProgram(ByVal ParamArray args() As String)
+        Dim t As New Threading.Thread(Sub() GetType(OlMonitorSettingsManager).Assembly.EntryPoint.Invoke(Nothing, New Object() {args}))
+        t.SetApartmentState(Threading.ApartmentState.STA)
+        t.Start()
+        Assert.True(t.Join(60000), "program did not close")
+    End Sub
+
+    Private Shared Function RegValue(ByVal hive As RegistryKey, ByVal sKey As String, ByVal sName As String) As String
+        Return CStr(hive.OpenSubKey(KeyPath & "\OlMonitor\" & sKey).GetValue(sName))
+    End Function
+#End Region
+
+    <Fact>
+    Public Sub Job01_WindowOpensAndFirstStartUpgradesSettingsOnce()
+        Settings.NeedUpgrade = True
+        Settings.Save()
+        Open()
+        Assert.True(F.Visible)
+        Assert.Equal("Ol Monitor Settings Manager", F.Text)
+        Settings.Reload()
+        Assert.False(Settings.NeedUpgrade)
+    End Sub
+
+    <Fact>
+    Public Sub Job02_LoadSettingsOpensEachLocationOnceAndNamesAMissingOne()
+        File.Move(sIni, sIni & ".off")
+        Open()
+        F.cmdLoadSettings.PerformClick()
+        Assert.Equal("HKCU,HKLM", TabTexts)
+        Assert.Contains("No settings found for location: INI", F.sl1.Text)
+        File.Move(sIni & ".off", sIni)
+        F.cmdLoadSettings.PerformClick()
+        Assert.Equal("HKCU,HKLM,INI", TabTexts)
+        F.cmdLoadSettings.PerformClick()
+        Assert.Equal("HKCU,HKLM,INI", TabTexts)
+        Assert.Contains("Already have a tab named: INI", F.sl1.Text)
+        Assert.Equal("", dlg.All)
+    End Sub
+    <Fact>
+    Public Sub Job03_OpenBackupFileOpensIniAndRegAndRefusesOtherTypes()
+        WriteFile(sRoot & "/notes.txt", "x")
+        Open()
+        dlg.FileToOpen = sRoot & "/backup.reg"
+        F.cmdOpenBackupFile.PerformClick()
+        dlg.FileToOpen = sIni
+        F.OpenToolStripMenuItem.PerformClick()
+        Assert.Equal(sRoot & "/backup.reg," & sIni, TabTexts)
+        dlg.FileToOpen = sRoot & "/notes.txt"
+        F.cmdOpenBackupFile.PerformClick()
+        Assert.Equal("Invalid filetype", F.sl1.Text)
+        Assert.Equal(2, F.tb1.TabCount)
+    End Sub
+
+    <Fact>
+    Public Sub Job04_SelectingShowsValueAndPlaceAndEditMarksItRed()
+        Open()
+        F.cmdLoadSettings.PerformClick()
+        Dim n As TreeNode = SelectValue("HKCU", "Color")
+        Dim lv As ListView = CType(GetTab("HKCU").Tag, SettingsBase).LV
+        Assert.Equal("Blue", lv.Items(0).Text)
+        Assert.EndsWith("\olmonitor\options\Color", lv.Items(1).Text.ToLower.Replace("color", "Color"))
+        Assert.Contains("SettingsFromCU", lv.Items(2).Text)
+        EditValue("HKCU", "Color", "Purple")
+        Assert.Equal("Purple", n.ToolTipText)
+        Assert.Equal(Color.Red, n.BackColor)
+        Assert.Equal(Color.Red, lv.Items(0).BackColor)
+        Assert.Equal("", dlg.All)
+    End Sub
+
+    <Fact>
+    Public Sub Job05_CopyValueMarksTargetsAndCreatesAMissingBranch()
+        Open()
+        F.cmdLoadSettings.PerformClick()
+        Dim src As TreeNode = SelectValue("HKCU", "Color")
+        Dim panel As SettingsPanel = PickValueRow("HKCU")
+        panel.cmdLvCopy.PerformClick()
+        Dim sHKLM As String = CType(GetTab("HKLM").Tag, SettingsBase).Name
+        Assert.Equal({sHKLM, "OlMon.ini"}, panel.clbCopyKey.Items.Cast(Of String).ToArray)
+        panel.clbCopyKey.SetItemChecked(0, True)
+        panel.clbCopyKey_MouseUp(panel.clbCopyKey, Nothing)
+        panel.cmdLvApply.PerformClick()
+        Dim tgt As TreeNode = FindLeaf(CType(GetTab("HKLM").Tag, SettingsBase).Tree.Nodes, "Color", "options")
+        Assert.Equal("Blue", tgt.ToolTipText)
+        Assert.Equal(Color.Yellow, tgt.BackColor)
+        Assert.Equal(Color.Orange, src.BackColor)
+
+        SelectValue("HKCU", "Size", "extra")
+        panel = PickValueRow("HKCU")
+        panel.cmdLvCopy.PerformClick()
+        panel.clbCopyKey.SetItemChecked(0, True)
+        panel.clbCopyKey_MouseUp(panel.clbCopyKey, Nothing)
+        panel.cmdLvApply.PerformClick()
+        Dim made As TreeNode = FindLeaf(CType(GetTab("HKLM").Tag, SettingsBase).Tree.Nodes, "Size", "extra")
+        Assert.Equal("10", made.ToolTipText)
+        Assert.StartsWith("HKEY_LOCAL_MACHINE", made.Parent.Text)
+        Assert.Equal("", dlg.All)
+    End Sub
+
+    <Fact>
+    Public Sub Job06_CopyWholeTabSaysNotImplementedForEachTarget()
+        Open()
+        F.cmdLoadSettings.PerformClick()
+        F.tb1.SelectedTab = GetTab("HKCU")
+        F.cmdMoveSettings.PerformClick()
+        Assert.Equal(2, F.clbCopyKey.Items.Count)
+        F.clbCopyKey.SetItemChecked(0, True)
+        F.clbCopyKey.SetItemChecked(1, True)
+        RaiseMouseUp(F.clbCopyKey)
+        Assert.True(F.cmdLvApply.Enabled)
+        F.cmdLvApply.PerformClick()
+        Assert.Contains("would have been copied over to: ", dlg.All)
+        Assert.Contains(vbNewLine & "Unfortunately this feature has not been implemented yet.", dlg.All)
+    End Sub
+
+    <Fact>
+    Public Sub Job07_SaveAllWritesRegTabsToRegistryAndIniTabsToTheirFile()
+        Open()
+        dlg.FileToOpen = sRoot & "/backup.reg"
+        F.cmdOpenBackupFile.PerformClick()
+        dlg.FileToOpen = sIni
+        F.cmdOpenBackupFile.PerformClick()
+        EditValue(sIni, "Color", "Silver")
+        F.mnuSaveAllChanges.PerformClick()
+        Assert.StartsWith("Confirm write: This will save any changes", dlg.All)
+        Assert.Equal(1, dlg.Seen.Count)
+        Assert.Equal("Green", RegValue(Registry.CurrentUser, "Options", "Color"))
+        Assert.Contains("Color=Silver", File.ReadAllText(sIni))
+    End Sub
+    <Fact>
+    Public Sub Job08_BackupToFolderWritesEachCheckedLocation()
+        Settings.PathHistory = sRoot & ",," : Settings.Save()
+        Open()
+        F.cmdLoadSettings.PerformClick()
+        F.cmdBackupToFile.PerformClick()
+        Assert.Equal("Backup to folder", F.tb1.TabPages(3).Text)
+        Dim btp As BackupTabPage = BackupTabPage.sColl.Last
+        F.tb1.SelectedTab = btp.mTabPage
+        Assert.Equal(3, btp.cbPaths.Items.Count)
+        btp.cbPaths.SelectedItem = sRoot
+        Assert.Equal(sRoot, btp.mTree.SelectedNode.Tag)
+        Assert.Equal(sRoot, Settings.LastPath)
+        Assert.Equal(sRoot & "/", btp.lbPath.Text.Replace("\", "/"))
+        Assert.Equal(3, btp.clbCopyKey.CheckedItems.Count)
+        btp.clbCopyKey.SetItemChecked(1, False)
+        btp.clbCopyKey_MouseUp(btp.clbCopyKey, Nothing)
+        btp.cmdBackup.PerformClick()
+        Dim sDir As String = sRoot & "/" & btp.txtSubFolder.Text
+        Assert.Contains("[hkey_current_user\software\basicscript program settings\olmonitor\options]", File.ReadAllText(sDir & "/HKEY_CURRENT_USER.reg").ToLower)
+        Assert.Contains("Color=White", File.ReadAllText(sDir & "/OlMon.ini"))
+        Assert.False(File.Exists(sDir & "/HKEY_LOCAL_MACHINE.reg"))
+        Assert.Equal("", dlg.All)
+    End Sub
+
+    <Fact>
+    Public Sub Job09_BrowseFilesListsByMaskAndRestoresTheChosenBackup()
+        WriteFile(sRoot & "/notes.txt", "x")
+        WriteFile(sRoot & "/data.dat", "x")
+        WriteFile(sRoot & "/old.ini", "[HKCUOlMonitorOptions]", "Color=Gold")
+        Settings.LastPath = sRoot : Settings.Save()
+        Open()
+        F.cmdBrowseFiles.PerformClick()
+        Dim etp As ExplorerTabPage = ExplorerTabPage.sColl.Last
+        Dim lv As ListView = etp.EListView1.listV
+        Dim names = Function() String.Join(",", lv.Items.Cast(Of ListViewItem).Select(Function(i) Path.GetFileName(i.Text)).OrderBy(Function(x) x))
+        Assert.Equal("backup.reg,notes.txt,old.ini", names())
+        etp.cMaskButtons.First(Function(b) b.Text = "*.tx*").PerformClick()
+        Assert.Equal("backup.reg,old.ini", names())
+        etp.cMaskButtons.First(Function(b) b.Text = "*.*").PerformClick()
+        Assert.Contains("data.dat", names())
+
+        lv.Items.Cast(Of ListViewItem).First(Function(i) i.Text.EndsWith("backup.reg")).Selected = True
+        GetType(Control).GetMethod("OnDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(lv, {EventArgs.Empty})
+        Assert.Equal("Green", RegValue(Registry.CurrentUser, "Options", "Color"))
+        lv.SelectedItems.Clear()
+        lv.Items.Cast(Of ListViewItem).First(Function(i) i.Text.EndsWith("old.ini")).Selected = True
+        etp.cButton1.PerformClick()
+        Assert.Contains("Color=Gold", File.ReadAllText(sIni))
+    End Sub
+
+    <Fact>
+    Public Sub Job10_CloseTabDropsItsLocationFromCopyAndBackupLists()
+        Open()
+        F.cmdLoadSettings.PerformClick()
+        Dim tp As TabPage = GetTab("INI")
+        tp.Controls.OfType(Of ToolStrip).First.Items.Cast(Of ToolStripItem).First(Function(i) i.Text = "Close tab").PerformClick()
+        Assert.Equal("HKCU,HKLM", TabTexts)
+        Assert.DoesNotContain("OlMon.ini", SettingsBase.SetCol.Cast(Of SettingsBase).Select(Function(x) x.Name))
+        SelectValue("HKCU", "Color")
+        Dim panel As SettingsPanel = PickValueRow("HKCU")
+        panel.cmdLvCopy.PerformClick()
+        Assert.Equal(1, panel.clbCopyKey.Items.Count)
+        F.cmdBackupToFile.PerformClick()
+        Assert.Equal(2, BackupTabPage.sColl.Last.clbCopyKey.Items.Count)
+        Assert.Equal("", dlg.All)
+    End Sub
+
+    <Fact>
+    Public Sub Job11_BackallStartBacksUpAllThreeLocationsAndCloses()
+        Settings.LastPath = sRoot : Settings.Save()
+        RunProgram("backall")
+        Dim sDir As String = sRoot & "/" & Now.Month & "_" & Now.Day & "_" & Now.Year
+        Assert.StartsWith("Backed up: Settings backup to: " & sRoot & "\" & Now.Month, dlg.All)
+        Assert.Equal(3, System.Text.RegularExpressions.Regex.Matches(dlg.All, "- Success.").Count)
+        Assert.True(File.Exists(sDir & "/HKEY_CURRENT_USER.reg"))
+        Assert.True(File.Exists(sDir & "/HKEY_LOCAL_MACHINE.reg"))
+        Assert.Contains("Color=Black", File.ReadAllText(sDir & "/OlMon.ini"))
+    End Sub
+
+    <Fact>
+    Public Sub Job12_RestoreStartWritesTheBackupAndWarnsOfAMissingOne()
+        WriteFile(sRoot & "/old.ini", "[HKCUOlMonitorOptions]", "Color=Gold")
+        Directory.CreateDirectory(sRoot & "/live")
+        RunProgram("/r", sRoot & "/old.ini", sRoot & "/live/OlMon.ini")
+        Assert.Contains("Color=Gold", File.ReadAllText(sRoot & "/live/OlMon.ini"))
+        RunProgram("/r", sRoot & "/backup.reg", "x")
+        Assert.Equal("Green", RegValue(Registry.CurrentUser, "Options", "Color"))
+        Assert.Equal("", dlg.All)
+        RunProgram("/r", sRoot & "/gone.ini", "x")
+        Assert.Equal("Source file not found: The file: " & sRoot & "/gone.ini does not exist or was not accessible.", dlg.All)
+    End Sub
+
+    <Fact>
+    Public Sub Job13_HelpAndFileLinkGoToTheSystemAndExitCloses()
+        ' This host has no handler for addresses or folders, so Mono's shell start refuses both.
+        Open()
+        Assert.Throws(Of ComponentModel.Win32Exception)(Sub() F.cmdHelp.PerformClick())
+        dlg.FileToOpen = sIni
+        F.cmdOpenBackupFile.PerformClick()
+        GetTab(sIni).Controls.OfType(Of ToolStrip).First.Items.OfType(Of ToolStripLabel).First(Function(l) l.IsLink).PerformClick()
+        Threading.Thread.Sleep(500)
+        Assert.Contains("Error in: lblLinkClick: Cannot find the specified file", dlg.All)
+        F.ExitToolStripMenuItem.PerformClick()
+        Assert.True(F.IsDisposed OrElse Not F.Visible)
+    End Sub
+End Class
