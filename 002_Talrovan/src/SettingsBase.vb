@@ -632,7 +632,7 @@ Public Class SettingsBase
                 Return sDir
             End If
 
-            sDir = CStr(Environment.SpecialFolder.ProgramFilesX86)
+            sDir = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFilesX86)
             If sDir <> "" Then
                 Return sDir
             End If

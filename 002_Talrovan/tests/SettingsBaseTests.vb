@@ -175,6 +175,25 @@ Public Class SettingsBaseTests
     End Sub
 
     <Fact>
+    Public Sub SGetProgFilesDirTakesX86ThenProgramFilesThenTheSystemFolder()
+        Dim x86 As String = Environment.GetEnvironmentVariable("PROGRAMFILES(X86)")
+        Dim pf As String = Environment.GetEnvironmentVariable("PROGRAMFILES")
+        Try
+            Environment.SetEnvironmentVariable("PROGRAMFILES(X86)", Nothing)
+            Environment.SetEnvironmentVariable("PROGRAMFILES", Nothing)
+            ' The system's own folder comes last, and Mono has none: no number stands in for it.
+            Assert.Null(SettingsBase.SGetProgFilesDir)
+            Environment.SetEnvironmentVariable("PROGRAMFILES", "/opt/pf")
+            Assert.Equal("/opt/pf", SettingsBase.SGetProgFilesDir)
+            Environment.SetEnvironmentVariable("PROGRAMFILES(X86)", "/opt/pf86")
+            Assert.Equal("/opt/pf86", SettingsBase.SGetProgFilesDir)
+        Finally
+            Environment.SetEnvironmentVariable("PROGRAMFILES(X86)", x86)
+            Environment.SetEnvironmentVariable("PROGRAMFILES", pf)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub FindNodeReturnsTheFirstMatchNotSkipped()
         Dim sb As New SettingsBase
         Dim tv As TreeView = SampleTree(sb, "95", "96")
