@@ -10,10 +10,11 @@ for p in */example/*.vbproj */tests/*.vbproj; do
 done
 # The vendor update server stand-in (loopback, with its hosts entry) for the Updater's tests.
 stubs/updateserver/serve.sh start
-trap 'stubs/updateserver/serve.sh stop' EXIT
+xvfb=
+trap '[ -z "$xvfb" ] || kill $xvfb 2>/dev/null; stubs/updateserver/serve.sh stop' EXIT
 if [ -z "${DISPLAY:-}" ]; then
     Xvfb :87 -screen 0 1280x1024x24 >/dev/null 2>&1 &
-    trap "kill $! 2>/dev/null; stubs/updateserver/serve.sh stop" EXIT
+    xvfb=$!
     export DISPLAY=:87
     sleep 1
 fi
