@@ -1028,6 +1028,10 @@ Public Class fUpdateMain
 
 
     Private Sub cmdHelp_Click(sender As Object, e As EventArgs) Handles cmdHelp.Click
-        Process.Start("http:\\www.vendor.example\Home\Support")
+        Try
+            Process.Start("http:\\www.vendor.example\Home\Support")
+        Catch ex As Exception
+            RaiseEvent OUError("Error in: cmdHelp_Click: " & ex.Message, ex)
+        End Try
     End Sub
 End Class

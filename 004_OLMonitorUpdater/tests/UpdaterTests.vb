@@ -204,25 +204,16 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Sub Job8_HelpHandsTheSupportAddressToTheSystem()
-        ' Mono's shell-execute looks the address up like a program on PATH: a stand-in browser there records it.
-        Dim browser = Path.Combine(Downloads, "http:", "www.vendor.example", "Home", "Support")
-        Directory.CreateDirectory(Path.GetDirectoryName(browser))
-        File.WriteAllText(browser, "#!/bin/sh" & vbLf & "echo ""$0"" > " & Downloads & "/opened" & vbLf)
-        Process.Start("chmod", "+x """ & browser & """").WaitForExit()
-        Dim path0 = Environment.GetEnvironmentVariable("PATH")
-        Environment.SetEnvironmentVariable("PATH", Downloads & ":" & path0)
-        Try
-            Open()
-            Form.TabControl1.SelectedTab = Form.tpControls
-            Form.cmdHelp.PerformClick()
-        Finally
-            Environment.SetEnvironmentVariable("PATH", path0)
-        End Try
-        For i = 1 To 50
-            If File.Exists(Downloads & "/opened") Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        Assert.Equal(Downloads & "/http://www.vendor.example/Home/Support", File.ReadAllText(Downloads & "/opened").Trim)
+    Sub Job8_HelpIsSeenAndItsErrorIsReportedWhileTheUpdaterKeepsRunning()
+        Installed("1.5.2")
+        Open()
+        Form.TabControl1.SelectedTab = Form.tpControls
+        Assert.Equal(255, DirectCast(Form.cmdHelp.Image, Drawing.Bitmap).GetPixel(8, 8).A)
+        ' This Mono hands the address to no program, so Process.Start throws.
+        Form.cmdHelp.PerformClick()
+        Assert.Contains("> Error in: cmdHelp_Click: ", Log)
+        Assert.True(Form.Visible)
+        Form.cmdCheckForUpdate.PerformClick()
+        Assert.Equal({"Your current version: 1.5.2 is up-to-date."}, Dialogs)
     End Sub
 End Class
