@@ -44,9 +44,8 @@ Public Class SettingsFromFILE
         Else
             If File.Exists(strFileLoc) = True Then
                 Me.FileLocation = strFileLoc
-                ' Takes the text after the last backslash, so "C:\Exports\Settings.reg" gives
-                ' "Settings.reg".
-                Me.Name = Me.FileLocation.Substring(Me.FileLocation.LastIndexOf("\") + 1)
+                ' Takes the file name, so "C:\Exports\Settings.reg" gives "Settings.reg".
+                Me.Name = IO.Path.GetFileName(Me.FileLocation)
 
             Else
                 ' When the file is missing, FileLocation stays unset and Name keeps whatever the
@@ -155,6 +154,11 @@ Public Class SettingsFromFILE
             For intCounter As Integer = 0 To strReg.Count - 1
                 Dim temRegLine As String = strReg.Item(intCounter)
                 Dim strTemReadLine As String = temRegLine.ToString
+                ' Key names ignore case (Mono writes them in lower case): a header in another case
+                ' is read as the section's own.
+                For Each vSection As TreeNode In {vFromCUMain, vFromCUOptions, vFromCUSettings, vFromCUStatus, vFromCUUser, vFromCUFileLocs, vFromCUTATS, vFromLMMain, vFromLMOptions, vFromLMSettings, vFromLMStatus, vFromLMUser, vFromLMFileLocs, vFromLMTATS}
+                    If String.Equals(strTemReadLine, "[" & vSection.Text & "]", StringComparison.OrdinalIgnoreCase) Then strTemReadLine = "[" & vSection.Text & "]"
+                Next
                 ' Declared without an initializer inside the loop, this variable keeps its value
                 ' from the previous pass in VB, which carries the current section from a header
                 ' line to the value lines after it.

@@ -56,7 +56,7 @@ Public Class SettingsFromINI
     ' on this object returns Nothing.
     If File.Exists(strFileLoc) Then
       FileLocation = strFileLoc
-      Name = FileLocation.Substring(FileLocation.LastIndexOf("\") + 1)
+      Name = IO.Path.GetFileName(FileLocation)
     Else
       Debug.Print("Could not find ini file.")
       Exit Sub

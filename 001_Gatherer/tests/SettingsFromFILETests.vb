@@ -11,13 +11,13 @@ Public Class SettingsFromFILETests
             Dim reg As String = s.WriteFile("Export.reg", String.Join(vbCrLf, {
                 "Windows Registry Editor Version 5.00", "",
                 "[HKEY_CURRENT_USER\Software\Elsewhere]", """Skipped""=""1""", "",
-                CU & "\Options]", """Interval""=""30""", "",
+                CU.ToLower & "\options]", """Interval""=""30""", "",
                 CU & "]", """Version""=""3.9""", "",
                 CU & "\FileLocations]", """SessionFile""=""C:\\s.ses""", "",
                 LM & "\TATS]", """Limit""=dword:0000001e", ""}))
             Dim sb As New SettingsFromFILE(reg)
             Dim tv As TreeView = sb.LoadSettings
-            ' The machine main key holds only TATS, so it is left out and so is the machine root.
+            ' Headers match in any case. The machine main key holds only TATS, so it is left out and so is the machine root.
             Assert.Equal(1, tv.Nodes.Count)
             Dim main As TreeNode = tv.Nodes(0).Nodes(0)
             Assert.Equal(CU.Substring(1), main.Text)

@@ -337,7 +337,7 @@ Public Class SettingsBase
 
     ''' <summary>
     ''' Depth first: each subkey becomes a branch node whose Text is the full key name and whose
-    ''' Name stays empty, and its own subkeys are added before its values. Each value becomes a leaf
+    ''' Name stays empty, and its own values are added before its subkeys, as a .reg file lists them. Each value becomes a leaf
     ''' with Text as the value name, Tag as this instance, ToolTipText as the data, Name as key path
     ''' plus "\" plus value name, and SelectedImageKey as the key path. WriteNode and RecurWalk rely
     ''' on exactly these fields.
@@ -356,7 +356,6 @@ Public Class SettingsBase
                     ' rights.
                     vNextReg = vRegKey.OpenSubKey(sKeyName, RegistryKeyPermissionCheck.Default, Security.AccessControl.RegistryRights.ExecuteKey)
                     vBranchNode = New TreeNode(vNextReg.Name)
-                    vBranchNode = CreateNodes(vBranchNode, vNextReg)
 
                     For Each sStringVal In vNextReg.GetValueNames
                         vBranchNode.Nodes.Add(sStringVal.ToString)
@@ -369,6 +368,7 @@ Public Class SettingsBase
                         ' the subkey path from it.
                         vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).SelectedImageKey = vNextReg.ToString
                     Next
+                    vBranchNode = CreateNodes(vBranchNode, vNextReg)
                     vParentNode.Nodes.Add(vBranchNode)
                 Catch secEx As Security.SecurityException
                     'cant get to something, just go on
@@ -393,7 +393,7 @@ Public Class SettingsBase
         Try
             For Each vNode In pCollection
                 If vNode.Name Is Nothing Then
-                ElseIf vNode.Name.IndexOf(strText) > 0 Then  'find matches for name 
+                ElseIf vNode.Name.IndexOf(strText, StringComparison.OrdinalIgnoreCase) > 0 Then  'find matches for name 
                     If strSkip <> "" Then
                         Debug.Print("check" & strSkip)
                         If strSkip = vNode.Name Then
@@ -573,14 +573,14 @@ Public Class SettingsBase
                     ' Exit Sub leaves the whole current collection, so the remaining siblings of a
                     ' FILE or INI leaf are neither written nor descended into.
                     If vSB.Location = Locs.FILE Or vSB.Location = Locs.INI Then Exit Sub
-                    If vNode.Name.IndexOf(HKLM) >= 0 Then
+                    If vNode.Name.IndexOf(HKLM, StringComparison.OrdinalIgnoreCase) >= 0 Then
                         ' The key path is cut from "Software" onward;
                         ' "HKEY_LOCAL_MACHINE\Software\BasicScript Program Settings\OlMonitor\Lab"
                         ' becomes "Software\BasicScript Program Settings\OlMonitor\Lab", opened
                         ' writable.
-                        vReg = Registry.LocalMachine.OpenSubKey(vNode.SelectedImageKey.Substring(vNode.SelectedImageKey.IndexOf("Software")), True)
+                        vReg = Registry.LocalMachine.OpenSubKey(vNode.SelectedImageKey.Substring(vNode.SelectedImageKey.IndexOf("Software", StringComparison.OrdinalIgnoreCase)), True)
                     Else
-                        vReg = Registry.CurrentUser.OpenSubKey(vNode.SelectedImageKey.Substring(vNode.SelectedImageKey.IndexOf("Software")), True)
+                        vReg = Registry.CurrentUser.OpenSubKey(vNode.SelectedImageKey.Substring(vNode.SelectedImageKey.IndexOf("Software", StringComparison.OrdinalIgnoreCase)), True)
                     End If
                     If vReg Is Nothing Then
                         Debug.Print("WriteNode: vReg nothing")

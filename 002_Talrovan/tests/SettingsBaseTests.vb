@@ -86,12 +86,15 @@ Public Class SettingsBaseTests
 
     <Fact>
     Public Sub LoadSettingsMirrorsTheHiveIntoATree()
+        Registry.CurrentUser.CreateSubKey(BasicPath & "\OlMonitor\" & Lab & "\inner").SetValue("Depth", "1")
         Dim sb As New SettingsBase With {.Source = Locs.HKCU}
         Dim tv As TreeView = sb.LoadSettings()
         Assert.Same(tv, sb.Tree)
         Assert.Equal(HKCU, tv.Nodes(0).Text, ignoreCase:=True)
         Dim leaf As TreeNode = sb.FindNode(Lab & "\Port", tv.Nodes)
-        Assert.Equal("Port", leaf.Text)
+        ' A key's own values come before its subkeys, as in a .reg file.
+        Assert.Same(leaf, leaf.Parent.Nodes(0))
+        Assert.EndsWith(Lab & "\inner", leaf.Parent.Nodes(1).Text)
         Assert.Equal("80", leaf.ToolTipText)
         Assert.EndsWith(Lab, leaf.SelectedImageKey)
         Assert.Same(sb, leaf.Tag)
@@ -163,10 +166,13 @@ Public Class SettingsBaseTests
 
     <Fact>
     Public Sub WriteSettingsWritesTheTreeBackToBothHivesButNotForFiles()
-        Dim sb As New SettingsBase With {.Location = Locs.HKCU}
-        Assert.True(sb.WriteSettings(SampleTree(sb, "95", "96")))
+        ' Trees loaded from the registry as Mono gives it, key names in lower case, go back to their own hive.
+        For Each sb As SettingsBase In {New SettingsBase With {.Source = Locs.HKCU}, New SettingsBase With {.Source = Locs.HKLM}}
+            sb.LoadSettings()
+            sb.FindNode(Lab & "\Port", sb.Tree.Nodes).ToolTipText = If(sb.Source = Locs.HKCU, "95", "96")
+            Assert.True(sb.WriteSettings(sb.Tree))
+        Next
         Assert.Equal("95", RegValue(Registry.CurrentUser, BasicPath & "\OlMonitor\" & Lab, "Port"))
-        Assert.Equal("x", RegValue(Registry.CurrentUser, BasicPath & "\OlMonitor\" & Lab, "Extra"))
         Assert.Equal("96", RegValue(Registry.LocalMachine, BasicPath & "\OlMonitor\" & Lab, "Port"))
         Dim sbFile As New SettingsBase With {.Location = Locs.FILE}
         Assert.True(sbFile.WriteSettings(SampleTree(sbFile, "97", "98")))

@@ -122,9 +122,8 @@ Public Class OlMonitorSettingsManager
             Dim setf1 As SettingsBase
 
             ' Each location picks a tab caption and a SettingsBase subclass: HKCU and HKLM use the
-            ' enum name, while INI and FILE use the text after the last backslash, e.g.
-            ' "C:\bk\cu.reg" gives "cu.reg", falling back to "INI" or "FILE" when no path is
-            ' given.
+            ' enum name, while INI and FILE use the file name, e.g. "C:\bk\cu.reg" gives
+            ' "cu.reg", falling back to "INI" or "FILE" when no path is given.
             Select Case Base
                 Case (SettingsBase.Locs.HKCU)
                     TPCU.Name = SettingsBase.Locs.HKCU.ToString
@@ -138,8 +137,8 @@ Public Class OlMonitorSettingsManager
                     setf1 = New SettingsFromLM
                 Case (SettingsBase.Locs.INI)
                     If strFileLoc <> "" Then
-                        TPCU.Name = strFileLoc.Substring(strFileLoc.LastIndexOf("\") + 1)
-                        strTabName = strFileLoc.Substring(strFileLoc.LastIndexOf("\") + 1)
+                        TPCU.Name = IO.Path.GetFileName(strFileLoc)
+                        strTabName = IO.Path.GetFileName(strFileLoc)
                         TPINI.ToolTipText = strFileLoc
                     Else
                         TPCU.Name = SettingsBase.Locs.INI.ToString
@@ -149,8 +148,8 @@ Public Class OlMonitorSettingsManager
                     setf1 = New SettingsFromINI(strFileLoc)
                 Case (SettingsBase.Locs.FILE)
                     If strFileLoc <> "" Then
-                        TPCU.Name = strFileLoc.Substring(strFileLoc.LastIndexOf("\") + 1)
-                        strTabName = strFileLoc.Substring(strFileLoc.LastIndexOf("\") + 1)
+                        TPCU.Name = IO.Path.GetFileName(strFileLoc)
+                        strTabName = IO.Path.GetFileName(strFileLoc)
                         TPINI.ToolTipText = strFileLoc
                     Else
                         TPCU.Name = "FILE"
@@ -535,8 +534,10 @@ Public Class OlMonitorSettingsManager
             ' goes directly above it with a 5 pixel gap.
             cmdLvApply.Left = clbCopyKey.Left - cmdLvApply.Width - 5
             cmdLvApply.Visible = True
-            ' Apply stays disabled until clbCopyKey_MouseUp sees at least one checked location.
+            ' Apply stays disabled until clbCopyKey_MouseUp sees at least one checked location,
+            ' and then copies the whole tab, not the node last selected.
             cmdLvApply.Enabled = False
+            cmdLvApply.Tag = Nothing
             ' The warning label is created fresh each time and is found again by its leading text
             ' in cmdLVCancel_Click, which disposes it; changing this text means changing that
             ' search too.
@@ -1328,7 +1329,7 @@ Public Class OlMonitorSettingsManager
             Dim n1 As TreeNode
             For Each n As TreeNode In pCollection
                 If n.Name Is Nothing Then
-                ElseIf n.Name.IndexOf(strText) > 0 Then
+                ElseIf n.Name.IndexOf(strText, StringComparison.OrdinalIgnoreCase) > 0 Then
                     If strSkip <> "" Then
                         Debug.Print("check" & strSkip)
                         If strSkip = n.Name Then
@@ -1361,7 +1362,7 @@ Public Class OlMonitorSettingsManager
             Dim n1 As TreeNode
             For Each n As TreeNode In pCollection
                 If n.Text Is Nothing Then
-                ElseIf n.Text.IndexOf(strText) > 0 Then
+                ElseIf n.Text.IndexOf(strText, StringComparison.OrdinalIgnoreCase) > 0 Then
                     If strSkip <> "" Then
                         Debug.Print("check" & strSkip)
                         If strSkip = n.Text Then

@@ -120,7 +120,7 @@ Public Class SettingsPanel
             ' The part from the first backslash onward is the path without its root. If the target
             ' node matches tn's own parent, one new child is enough; otherwise whole levels are
             ' missing.
-            If sourcepBase.Text.Substring(sourcepBase.Text.IndexOf("\")) = fnTn.Text.Substring(fnTn.Text.IndexOf("\")) Then
+            If String.Equals(sourcepBase.Text.Substring(sourcepBase.Text.IndexOf("\")), fnTn.Text.Substring(fnTn.Text.IndexOf("\")), StringComparison.OrdinalIgnoreCase) Then
                 Dim newNode As TreeNode
                 Dim newtext As String
                 'Less than 0 means we are at a base node, reuse the \ character for the new base tree 
@@ -148,9 +148,9 @@ Public Class SettingsPanel
                 Dim newImageKey As String
                 If tn.SelectedImageKey.IndexOf("\") > 0 Then
                     newImageKey = tn.SelectedImageKey.Substring(tn.SelectedImageKey.IndexOf("\"))
-                    ' The image key takes its prefix from sb.Name rather than from the target
-                    ' node's text, so sb.Name must contain a backslash or Substring throws.
-                    newImageKey = sb.Name.Substring(0, sb.Name.IndexOf("\")) & newImageKey
+                    ' The image key takes its prefix from the target node's text too, as a file
+                    ' location's Name is a file name with no backslash.
+                    newImageKey = fnTn.Text.Substring(0, fnTn.Text.IndexOf("\")) & newImageKey
 
                 Else
                     newImageKey = tn.SelectedImageKey
@@ -204,7 +204,7 @@ Public Class SettingsPanel
 
 
                 ' A match means pBase is the next level that is missing under baseNode.
-                If fnTn.Text.Substring(fnTn.Text.IndexOf("\")) = baseNode.Text.Substring(baseNode.Text.IndexOf("\")) Then
+                If String.Equals(fnTn.Text.Substring(fnTn.Text.IndexOf("\")), baseNode.Text.Substring(baseNode.Text.IndexOf("\")), StringComparison.OrdinalIgnoreCase) Then
 
                     Dim newNode As TreeNode
                     Dim newtext As String
@@ -227,7 +227,7 @@ Public Class SettingsPanel
                     Dim newImageKey As String
                     If pBase.SelectedImageKey.IndexOf("\") > 0 Then
                         newImageKey = pBase.SelectedImageKey.Substring(pBase.SelectedImageKey.IndexOf("\"))
-                        newImageKey = sb.Name.Substring(0, sb.Name.IndexOf("\")) & newImageKey
+                        newImageKey = baseNode.Text.Substring(0, baseNode.Text.IndexOf("\")) & newImageKey
 
                     Else
                         newImageKey = pBase.SelectedImageKey

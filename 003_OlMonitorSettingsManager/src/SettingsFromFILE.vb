@@ -52,7 +52,7 @@ Public Class SettingsFromFILE
             ' set relative FileLocation variable
             FileLocation = strFileLoc
             ' Set the name, chop off the path, keep just the file name
-            Me.Name = Me.FileLocation.Substring(strFileLoc.LastIndexOf("\") + 1)
+            Me.Name = IO.Path.GetFileName(Me.FileLocation)
         Else
             ' A missing file leaves FileLocation and Name unset, but the object still goes through
             ' the naming loop below and is added to SetCol. LoadSettings will then return Nothing
@@ -137,7 +137,7 @@ Public Class SettingsFromFILE
             'Set the tempoarary list to nothing
             Dim vFileList As List(Of String)
             ' Non-blank lines are kept untrimmed, so the section headers matched below must match
-            ' the file's lines exactly, including case and any surrounding spaces.
+            ' the file's lines exactly, apart from case, including any surrounding spaces.
             vFileList = New List(Of String)
             ' Read the file into the internal list
             Dim vReg As New System.IO.StreamReader(Me.FileLocation)
@@ -191,6 +191,11 @@ Public Class SettingsFromFILE
                 Dim str As String = vFileList(i)
                 ' is the begining the static reg beginning ?
                 Dim strTmp As String = str.ToString
+                ' Key names ignore case (Mono writes them in lower case): a header in another case
+                ' is read as the section's own.
+                For Each ndSection As TreeNode In {ndRootCU, ndRootC, ndRootC1, ndRootC2, ndRootC3, ndRootC4, ndRootC5, ndRootLM, ndRoot, ndRoot1, ndRoot2, ndRoot3, ndRoot4, ndRoot5}
+                    If String.Equals(strTmp, "[" & ndSection.Text & "]", StringComparison.OrdinalIgnoreCase) Then strTmp = "[" & ndSection.Text & "]"
+                Next
                 Select Case strTmp
                     Case "Windows Registry Editor Version 5.00"
                     Case "[HKEY_CURRENT_USER\Software\BasicScript Program Settings\OlMonitor]"
@@ -314,12 +319,12 @@ Public Class SettingsFromFILE
                         Dim vReg As Microsoft.Win32.RegistryKey
                         ' The hive is chosen only by whether the text of HKLM appears anywhere in
                         ' the node's Name. Every other node goes to the current user hive.
-                        If nd.Name.IndexOf(HKLM) >= 0 Then
+                        If nd.Name.IndexOf(HKLM, StringComparison.OrdinalIgnoreCase) >= 0 Then
                             'open everything below the software hive (local machine)
-                            vReg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(nd.SelectedImageKey.Substring(nd.SelectedImageKey.IndexOf("Software")), True)
+                            vReg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(nd.SelectedImageKey.Substring(nd.SelectedImageKey.IndexOf("Software", StringComparison.OrdinalIgnoreCase)), True)
                         Else
                             'open everything below the software hive (current user)
-                            vReg = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(nd.SelectedImageKey.Substring(nd.SelectedImageKey.IndexOf("Software")), True)
+                            vReg = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(nd.SelectedImageKey.Substring(nd.SelectedImageKey.IndexOf("Software", StringComparison.OrdinalIgnoreCase)), True)
                         End If
 
                         ' OpenSubKey returns Nothing for a key that does not exist. In that case

@@ -8,15 +8,12 @@ Imports System.Reflection
 Public Class DialogCloser
     Implements IDisposable
 
-    Public Shared ReadOnly Seen As New List(Of String)
+    Public ReadOnly Seen As New List(Of String)
     Public FileToOpen As String
     Private bRun As Boolean = True
+    Private ReadOnly t As New Threading.Thread(AddressOf Watch)
 
     Public Sub New()
-        SyncLock Seen
-            Seen.Clear()
-        End SyncLock
-        Dim t As New Threading.Thread(AddressOf Watch)
         t.IsBackground = True
         t.Start()
     End Sub
@@ -67,5 +64,6 @@ Public Class DialogCloser
 
     Public Sub Dispose() Implements IDisposable.Dispose
         bRun = False
+        t.Join()
     End Sub
 End Class

@@ -26,12 +26,13 @@ Public Class SettingsManagerTests
         For i As Integer = 0 To 1
             bHadKey(i) = hives(i).OpenSubKey(KeyPath) IsNot Nothing
             hives(i).CreateSubKey(KeyPath & "\OlMonitor\Options").SetValue("Color", If(i = 0, "Blue", "Red"))
+            hives(i).OpenSubKey(KeyPath & "\OlMonitor", True).SetValue("Version", If(i = 0, "1.5.0", "1.4.9"))
         Next
-        Registry.CurrentUser.CreateSubKey(KeyPath & "\OlMonitor\Extra").SetValue("Size", "10")
+        Registry.CurrentUser.CreateSubKey(KeyPath & "\OlMonitor\User").SetValue("Size", "10")
         WriteFile(sIni, "[HKCUOlMonitorOptions]", "Color=White", "[HKLMOlMonitorOptions]", "Color=Black")
         WriteFile(sRoot & "/backup.reg", "Windows Registry Editor Version 5.00", "",
-                  "[HKEY_CURRENT_USER\Software\BasicScript Program Settings\OlMonitor]", """Root""=""C:\\OlMon""", "",
-                  "[HKEY_CURRENT_USER\Software\BasicScript Program Settings\OlMonitor\Options]", """Color""=""Green""")
+                  "[HKEY_CURRENT_USER\software\basicscript program settings\olmonitor]", """Root""=""C:\\OlMon""", "",
+                  "[HKEY_CURRENT_USER\software\basicscript program settings\olmonitor\options]", """Color""=""Green""")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -98,8 +99,25 @@ Public Class SettingsManagerTests
         Return SettingsPanel.sColl.Last
     End Function
 
-    Private Sub EditValue(ByVal sTab As String, ByVal sText As String, ByVal sNew As String)
-        SelectValue(sTab, sText)
+    Private Function Leaf(ByVal sTab As String, ByVal sText As String, ByVal sParentEnd As String) As TreeNode
+        Return FindLeaf(CType(GetTab(sTab).Tag, SettingsBase).Tree.Nodes, sText, sParentEnd)
+    End Function
+
+    ''' <summary>Copies the value sText below a key ending in sParentEnd on tab sTab to the named locations.</summary>
+    Private Function CopyValue(ByVal sTab As String, ByVal sText As String, ByVal sParentEnd As String, ByVal ParamArray targets() As String) As TreeNode
+        Dim src As TreeNode = SelectValue(sTab, sText, sParentEnd)
+        Dim panel As SettingsPanel = PickValueRow(sTab)
+        panel.cmdLvCopy.PerformClick()
+        For Each sTarget As String In targets
+            panel.clbCopyKey.SetItemChecked(panel.clbCopyKey.Items.IndexOf(sTarget), True)
+        Next
+        panel.clbCopyKey_MouseUp(panel.clbCopyKey, Nothing)
+        panel.cmdLvApply.PerformClick()
+        Return src
+    End Function
+
+    Private Sub EditValue(ByVal sTab As String, ByVal sText As String, ByVal sNew As String, Optional ByVal sParentEnd As String = "options")
+        SelectValue(sTab, sText, sParentEnd)
         PickValueRow(sTab).cmdLvEdit.PerformClick()
         Dim item As ListViewItem = F.selectedLvItem
         Dim ic As Object = GetType(ListView).GetField("item_control", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(item.ListView)
@@ -159,7 +177,9 @@ Public Class SettingsManagerTests
         F.cmdOpenBackupFile.PerformClick()
         dlg.FileToOpen = sIni
         F.OpenToolStripMenuItem.PerformClick()
-        Assert.Equal(sRoot & "/backup.reg," & sIni, TabTexts)
+        Assert.Equal("backup.reg,OlMon.ini", TabTexts)
+        ' The .reg file's headers are in lower case, as Mono writes key names.
+        Assert.Equal("Green", Leaf("backup.reg", "Color", "options").ToolTipText)
         dlg.FileToOpen = sRoot & "/notes.txt"
         F.cmdOpenBackupFile.PerformClick()
         Assert.Equal("Invalid filetype", F.sl1.Text)
@@ -186,26 +206,25 @@ Public Class SettingsManagerTests
     Public Sub Job05_CopyValueMarksTargetsAndCreatesAMissingBranch()
         Open()
         F.cmdLoadSettings.PerformClick()
-        Dim src As TreeNode = SelectValue("HKCU", "Color")
-        Dim panel As SettingsPanel = PickValueRow("HKCU")
-        panel.cmdLvCopy.PerformClick()
+        dlg.FileToOpen = sRoot & "/backup.reg"
+        F.cmdOpenBackupFile.PerformClick()
+        Dim sHKCU As String = CType(GetTab("HKCU").Tag, SettingsBase).Name
         Dim sHKLM As String = CType(GetTab("HKLM").Tag, SettingsBase).Name
-        Assert.Equal({sHKLM, "OlMon.ini"}, panel.clbCopyKey.Items.Cast(Of String).ToArray)
-        panel.clbCopyKey.SetItemChecked(0, True)
-        panel.clbCopyKey_MouseUp(panel.clbCopyKey, Nothing)
-        panel.cmdLvApply.PerformClick()
-        Dim tgt As TreeNode = FindLeaf(CType(GetTab("HKLM").Tag, SettingsBase).Tree.Nodes, "Color", "options")
-        Assert.Equal("Blue", tgt.ToolTipText)
-        Assert.Equal(Color.Yellow, tgt.BackColor)
+        Dim src As TreeNode = CopyValue("backup.reg", "Color", "options", sHKCU)
+        Assert.Equal("Green", Leaf("HKCU", "Color", "options").ToolTipText)
         Assert.Equal(Color.Orange, src.BackColor)
 
-        SelectValue("HKCU", "Size", "extra")
-        panel = PickValueRow("HKCU")
-        panel.cmdLvCopy.PerformClick()
-        panel.clbCopyKey.SetItemChecked(0, True)
-        panel.clbCopyKey_MouseUp(panel.clbCopyKey, Nothing)
-        panel.cmdLvApply.PerformClick()
-        Dim made As TreeNode = FindLeaf(CType(GetTab("HKLM").Tag, SettingsBase).Tree.Nodes, "Size", "extra")
+        CopyValue("HKCU", "Color", "options", sHKLM, "OlMon.ini")
+        For Each sTab As String In {"HKCU", "HKLM", "INI"}
+            Assert.Equal("Green", Leaf(sTab, "Color", "options").ToolTipText)
+            Assert.Equal(If(sTab = "HKCU", Color.Orange, Color.Yellow), Leaf(sTab, "Color", "options").BackColor)
+        Next
+
+        ' Missing values and branches are made in the target.
+        CopyValue("HKCU", "Version", "olmonitor", "backup.reg")
+        Assert.Equal("1.5.0", Leaf("backup.reg", "Version", "olmonitor").ToolTipText)
+        CopyValue("HKCU", "Size", "user", sHKLM)
+        Dim made As TreeNode = Leaf("HKLM", "Size", "user")
         Assert.Equal("10", made.ToolTipText)
         Assert.StartsWith("HKEY_LOCAL_MACHINE", made.Parent.Text)
         Assert.Equal("", dlg.All)
@@ -215,7 +234,8 @@ Public Class SettingsManagerTests
     Public Sub Job06_CopyWholeTabSaysNotImplementedForEachTarget()
         Open()
         F.cmdLoadSettings.PerformClick()
-        F.tb1.SelectedTab = GetTab("HKCU")
+        ' Even after a value was selected, Apply takes the whole tab.
+        SelectValue("HKCU", "Color")
         F.cmdMoveSettings.PerformClick()
         Assert.Equal(2, F.clbCopyKey.Items.Count)
         F.clbCopyKey.SetItemChecked(0, True)
@@ -225,19 +245,23 @@ Public Class SettingsManagerTests
         F.cmdLvApply.PerformClick()
         Assert.Contains("would have been copied over to: ", dlg.All)
         Assert.Contains(vbNewLine & "Unfortunately this feature has not been implemented yet.", dlg.All)
+        Assert.Equal("Red", Leaf("HKLM", "Color", "options").ToolTipText)
     End Sub
 
     <Fact>
-    Public Sub Job07_SaveAllWritesRegTabsToRegistryAndIniTabsToTheirFile()
+    Public Sub Job07_SaveAllWritesEachTabToItsOwnPlace()
         Open()
+        F.cmdLoadSettings.PerformClick()
         dlg.FileToOpen = sRoot & "/backup.reg"
         F.cmdOpenBackupFile.PerformClick()
-        dlg.FileToOpen = sIni
-        F.cmdOpenBackupFile.PerformClick()
-        EditValue(sIni, "Color", "Silver")
+        EditValue("HKCU", "Version", "1.6.0", "olmonitor")
+        EditValue("HKLM", "Color", "Pink")
+        EditValue("INI", "Color", "Silver")
         F.mnuSaveAllChanges.PerformClick()
         Assert.StartsWith("Confirm write: This will save any changes", dlg.All)
         Assert.Equal(1, dlg.Seen.Count)
+        Assert.Equal("1.6.0", CStr(Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor").GetValue("Version")))
+        Assert.Equal("Pink", RegValue(Registry.LocalMachine, "Options", "Color"))
         Assert.Equal("Green", RegValue(Registry.CurrentUser, "Options", "Color"))
         Assert.Contains("Color=Silver", File.ReadAllText(sIni))
     End Sub
@@ -246,8 +270,10 @@ Public Class SettingsManagerTests
         Settings.PathHistory = sRoot & ",," : Settings.Save()
         Open()
         F.cmdLoadSettings.PerformClick()
+        dlg.FileToOpen = sRoot & "/backup.reg"
+        F.cmdOpenBackupFile.PerformClick()
         F.cmdBackupToFile.PerformClick()
-        Assert.Equal("Backup to folder", F.tb1.TabPages(3).Text)
+        Assert.Equal("Backup to folder", F.tb1.TabPages(4).Text)
         Dim btp As BackupTabPage = BackupTabPage.sColl.Last
         F.tb1.SelectedTab = btp.mTabPage
         Assert.Equal(3, btp.cbPaths.Items.Count)
@@ -255,7 +281,7 @@ Public Class SettingsManagerTests
         Assert.Equal(sRoot, btp.mTree.SelectedNode.Tag)
         Assert.Equal(sRoot, Settings.LastPath)
         Assert.Equal(sRoot & "/", btp.lbPath.Text.Replace("\", "/"))
-        Assert.Equal(3, btp.clbCopyKey.CheckedItems.Count)
+        Assert.Equal(4, btp.clbCopyKey.CheckedItems.Count)
         btp.clbCopyKey.SetItemChecked(1, False)
         btp.clbCopyKey_MouseUp(btp.clbCopyKey, Nothing)
         btp.cmdBackup.PerformClick()
@@ -263,6 +289,7 @@ Public Class SettingsManagerTests
         Assert.Contains("[hkey_current_user\software\basicscript program settings\olmonitor\options]", File.ReadAllText(sDir & "/HKEY_CURRENT_USER.reg").ToLower)
         Assert.Contains("Color=White", File.ReadAllText(sDir & "/OlMon.ini"))
         Assert.False(File.Exists(sDir & "/HKEY_LOCAL_MACHINE.reg"))
+        Assert.Contains("Green", File.ReadAllText(sDir & "/backup.reg"))
         Assert.Equal("", dlg.All)
     End Sub
 
@@ -319,6 +346,14 @@ Public Class SettingsManagerTests
         Assert.True(File.Exists(sDir & "/HKEY_CURRENT_USER.reg"))
         Assert.True(File.Exists(sDir & "/HKEY_LOCAL_MACHINE.reg"))
         Assert.Contains("Color=Black", File.ReadAllText(sDir & "/OlMon.ini"))
+
+        ' Changed values come back from that backup, each to its own key.
+        Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor", True).SetValue("Version", "9.9.9")
+        Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor\Options", True).SetValue("Color", "Changed")
+        RunProgram("/r", sDir & "/HKEY_CURRENT_USER.reg", "x")
+        Assert.Equal("1.5.0", CStr(Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor").GetValue("Version")))
+        Assert.Equal("Blue", RegValue(Registry.CurrentUser, "Options", "Color"))
+        Assert.Null(Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor\Options").GetValue("Version"))
     End Sub
 
     <Fact>
@@ -335,15 +370,31 @@ Public Class SettingsManagerTests
     End Sub
 
     <Fact>
-    Public Sub Job13_HelpAndFileLinkGoToTheSystemAndExitCloses()
-        ' This host has no handler for addresses or folders, so Mono's shell start refuses both.
+    Public Sub Job13_HelpGoesToTheSystemTheFileLinkToExplorerAndExitCloses()
+        ' This host has no handler for addresses, so Mono's shell start refuses Help.
         Open()
         Assert.Throws(Of ComponentModel.Win32Exception)(Sub() F.cmdHelp.PerformClick())
         dlg.FileToOpen = sIni
         F.cmdOpenBackupFile.PerformClick()
-        GetTab(sIni).Controls.OfType(Of ToolStrip).First.Items.OfType(Of ToolStripLabel).First(Function(l) l.IsLink).PerformClick()
-        Threading.Thread.Sleep(500)
-        Assert.Contains("Error in: lblLinkClick: Cannot find the specified file", dlg.All)
+        ' The Explorer stand-in, as start.sh puts it on the PATH.
+        Dim sPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/explorer")) & ":" & sPath)
+        Try
+            GetTab("OlMon.ini").Controls.OfType(Of ToolStrip).First.Items.OfType(Of ToolStripLabel).First(Function(l) l.IsLink).PerformClick()
+        Finally
+            Environment.SetEnvironmentVariable("PATH", sPath)
+        End Try
+        Dim sWanted As String = "/Explorer.exe" & vbNullChar & Path.GetDirectoryName(sIni) & vbNullChar
+        Dim explorer As Process = Nothing
+        For i As Integer = 1 To 100
+            explorer = Process.GetProcesses.FirstOrDefault(Function(p) File.Exists("/proc/" & p.Id & "/cmdline") AndAlso File.ReadAllText("/proc/" & p.Id & "/cmdline").Contains(sWanted))
+            If explorer IsNot Nothing Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        ' It keeps its window open until it is closed.
+        Assert.False(explorer.WaitForExit(2000))
+        explorer.Kill()
+        Assert.Equal("", dlg.All)
         F.ExitToolStripMenuItem.PerformClick()
         Assert.True(F.IsDisposed OrElse Not F.Visible)
     End Sub
