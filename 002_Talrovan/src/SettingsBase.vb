@@ -337,10 +337,10 @@ Public Class SettingsBase
 
     ''' <summary>
     ''' Depth first: each subkey becomes a branch node whose Text is the full key name and whose
-    ''' Name stays empty, and its own values are added before its subkeys, as a .reg file lists them. Each value becomes a leaf
-    ''' with Text as the value name, Tag as this instance, ToolTipText as the data, Name as key path
-    ''' plus "\" plus value name, and SelectedImageKey as the key path. WriteNode and RecurWalk rely
-    ''' on exactly these fields.
+    ''' Name stays empty, and its own values are added before its subkeys, as a .reg file lists
+    ''' them. Each value becomes a leaf with Text as the value name, Tag as this instance,
+    ''' ToolTipText as the data, Name as key path plus "\" plus value name, and SelectedImageKey as
+    ''' the key path. WriteNode and RecurWalk rely on exactly these fields.
     ''' </summary>
     Public Overridable Function CreateNodes(ByVal vParentNode As TreeNode, ByVal vRegKey As RegistryKey) As TreeNode
 
