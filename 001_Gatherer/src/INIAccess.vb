@@ -139,13 +139,13 @@ Module INIAccess
             If iniSrc.Configs(sSection.Trim) Is Nothing Then iniSrc.Configs.Add(sSection.Trim())
             iniSrc.Configs(sSection.Trim()).Set(sKey.Trim(), sVal.Trim())
             iniSrc.Save()
-            If iniSrc.Configs(sSection).Get(sKey).Trim <> sVal.Trim Then
+            If iniSrc.Configs(sSection.Trim()).Get(sKey.Trim()).Trim <> sVal.Trim Then
                 RaiseEvent INIAlert("NINI check: failed to write value: " & sVal & " to item: " & sKey)
                 Return False
             End If
             ' A Nothing default makes a missing key read back empty, which fails here because
             ' empty values were rejected above.
-            If INIRead(sFile, sSection, sKey, Nothing).Trim <> sVal.Trim Then
+            If INIRead(sFile, sSection.Trim(), sKey.Trim(), Nothing).Trim <> sVal.Trim Then
                 RaiseEvent INIAlert("INI read check: failed to write value: " & sVal & " to item: " & sKey)
                 Return False
             End If

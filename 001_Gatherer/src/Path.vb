@@ -122,7 +122,7 @@ Public Class Path
 
         ' Picks INI when the session file sets UseProfiles to true, HKCU when the HKCU
         ' Settings/Root value equals Constants.HKCU, and HKLM otherwise; on an exception it
-        ' returns the Locs member with value zero.
+        ' returns Locs.UNKNOWN, for which no settings key is opened.
         Try
             'Prefer the commands in the enviroment file session file, namely UseProfiles=true/false
             'This new method is necessary now that we have trials of OlMonitor v3.9+
@@ -155,6 +155,7 @@ Public Class Path
 
         Catch ex As Exception
             RaiseEvent PthErrorS("Error in: GetSettingsRoot: " & ex.Message, ex)
+            Return SettingsBase.Locs.UNKNOWN
         End Try
 
     End Function
@@ -344,6 +345,7 @@ Public Class Path
                 ' RegistryKey.GetValue expands by default; a missing key leaves hMkey Nothing, the
                 ' call throws, and the function returns Nothing after raising PthErrorS.
                 commonDoc = CStr(hMkey.GetValue("Common Documents"))
+                hMkey.Close()
             End If
 
             Debug.Print(commonDoc)
@@ -370,6 +372,7 @@ Public Class Path
             If commonDoc Is Nothing OrElse commonDoc.Trim = Nothing Then
                 hMkey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\User Shell Folders")
                 commonDoc = CStr(hMkey.GetValue("Common Desktop"))
+                hMkey.Close()
             End If
 
             Debug.Print(commonDoc)

@@ -129,6 +129,7 @@ Public Class SettingsFromFILE
                     strReg.Add(line)
                 End If
             Loop
+            sr.Close()
 
             ' Section nodes carry the full key path without brackets as their text, which later
             ' prefixes each value node's Name.
@@ -149,8 +150,9 @@ Public Class SettingsFromFILE
             vFromCUTATS = New TreeNode("HKEY_CURRENT_USER\Software\BasicScript Program Settings\OlMonitor\TATS")
             vFromCUUser = New TreeNode("HKEY_CURRENT_USER\Software\BasicScript Program Settings\OlMonitor\User")
 
-            ' A header line selects the current section; any other line is taken as a value of the
-            ' last selected section, and lines before the first known header are skipped.
+            ' A header line selects the current section; any other line with an "=" is taken as a
+            ' value of the last selected section, and lines before the first known header or after
+            ' another key's header are skipped.
             For intCounter As Integer = 0 To strReg.Count - 1
                 Dim temRegLine As String = strReg.Item(intCounter)
                 Dim strTemReadLine As String = temRegLine.ToString
@@ -193,17 +195,26 @@ Public Class SettingsFromFILE
                     vCurrentVar = vFromLMFileLocs
                 ElseIf strTemReadLine = "[HKEY_LOCAL_MACHINE\Software\BasicScript Program Settings\OlMonitor\TATS]" Then
                     vCurrentVar = vFromLMTATS
-                ElseIf vCurrentVar Is Nothing Then
+                ElseIf strTemReadLine.StartsWith("[") Then
+                    vCurrentVar = Nothing
+                ElseIf vCurrentVar Is Nothing OrElse temRegLine.IndexOf("=") < 0 Then
                     'Do nothing
                 Else
                     ' Only sections that receive at least one value are tagged with this object.
                     vCurrentVar.Tag = Me
-                    ' The text before the first "=" becomes the node text and the rest becomes its
-                    ' tooltip, both with quotes removed; for "Interval"="30" the leaf reads
+                    ' The text before the first "=" becomes the node text with quotes removed and the
+                    ' rest becomes its tooltip: quoted data loses its outer quotes and its escapes, and
+                    ' a dword reads as its decimal number. For "Interval"="30" the leaf reads
                     ' Interval, has tooltip 30, and its Name ends in "\Interval".
                     Dim tnTemp As New TreeNode(temRegLine.Substring(0, temRegLine.IndexOf("=")).Replace("""", ""))
                     tnTemp.Tag = Me
-                    tnTemp.ToolTipText = temRegLine.Substring(temRegLine.IndexOf("=") + 1).Replace("""", "")
+                    Dim strData As String = temRegLine.Substring(temRegLine.IndexOf("=") + 1)
+                    If strData.Length > 1 AndAlso strData.StartsWith("""") AndAlso strData.EndsWith("""") Then
+                        strData = Text.RegularExpressions.Regex.Replace(strData.Substring(1, strData.Length - 2), "\\([\\""])", "$1")
+                    ElseIf strData.StartsWith("dword:") Then
+                        strData = Convert.ToInt32(strData.Substring(6), 16).ToString
+                    End If
+                    tnTemp.ToolTipText = strData
                     tnTemp.Name = vCurrentVar.Text & "\" & tnTemp.Text
                     vCurrentVar.Nodes.Add(tnTemp)
                 End If
@@ -226,10 +237,9 @@ Public Class SettingsFromFILE
             If vFromCUTATS.Nodes.Count > 0 Then vFromCUMain.Nodes.Add(vFromCUTATS)
             If vFromCUUser.Nodes.Count > 0 Then vFromCUMain.Nodes.Add(vFromCUUser)
 
-            ' The main key is kept only with more than one child, so a main key holding just a
-            ' single value or a single subsection is left out of the tree.
-            If vFromLMMain.Nodes.Count > 1 Then vFromLM.Nodes.Add(vFromLMMain)
-            If vFromCUMain.Nodes.Count > 1 Then vFromCU.Nodes.Add(vFromCUMain)
+            ' The main key is kept when it holds a value or a subsection.
+            If vFromLMMain.Nodes.Count > 0 Then vFromLM.Nodes.Add(vFromLMMain)
+            If vFromCUMain.Nodes.Count > 0 Then vFromCU.Nodes.Add(vFromCUMain)
 
             Me.Tree = New TreeView
             ' A hive root with nothing under it is not added, so a file with no recognised values
@@ -267,12 +277,12 @@ Public Class SettingsFromFILE
                 ' The hive depends on whether Name contains the HKLM text. The subkey path is
                 ' taken from SelectedImageKey starting at "Software", so that key must contain
                 ' "Software".
-                If nd.Name.IndexOf(HKLM) >= 0 Then
+                If nd.Name.IndexOf(HKLM, StringComparison.OrdinalIgnoreCase) >= 0 Then
                     ' OpenSubKey with True asks for write access and returns Nothing when the key
                     ' does not exist, in which case nothing is written.
-                    vReg = Registry.LocalMachine.OpenSubKey(nd.SelectedImageKey.Substring(nd.SelectedImageKey.IndexOf("Software")), True)
+                    vReg = Registry.LocalMachine.OpenSubKey(nd.SelectedImageKey.Substring(nd.SelectedImageKey.IndexOf("Software", StringComparison.OrdinalIgnoreCase)), True)
                 Else
-                    vReg = Registry.CurrentUser.OpenSubKey(nd.SelectedImageKey.Substring(nd.SelectedImageKey.IndexOf("Software")), True)
+                    vReg = Registry.CurrentUser.OpenSubKey(nd.SelectedImageKey.Substring(nd.SelectedImageKey.IndexOf("Software", StringComparison.OrdinalIgnoreCase)), True)
                 End If
 
                 If vReg Is Nothing Then
@@ -302,6 +312,7 @@ Public Class SettingsFromFILE
                     Else
                         Debug.Print("Setting same " & nd.ToolTipText.ToString & " no write.")
                     End If
+                    vReg.Close()
 
                 End If
             End If

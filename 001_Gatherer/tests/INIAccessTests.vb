@@ -36,6 +36,8 @@ Public Class INIAccessTests
                 Dim ini As String = s.WriteFile("nini.ini", "[Options]" & vbCrLf & "Interval=5" & vbCrLf)
                 Assert.True(INIAccess.NiniWrite(ini, "Options", "Interval", " 30 "))
                 Assert.True(INIAccess.NiniWrite(ini, "Nëw", "Kéy", "välue"))
+                Assert.True(INIAccess.NiniWrite(ini, " Options ", " Port ", "80"))
+                Assert.Equal("80", INIAccess.INIRead(ini, "Options", "Port"))
                 Assert.Equal("30", INIAccess.INIRead(ini, "Options", "Interval"))
                 Assert.Equal("välue", INIAccess.INIRead(ini, "Nëw", "Kéy"))
                 Assert.Empty(alerts)

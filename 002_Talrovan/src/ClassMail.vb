@@ -40,16 +40,18 @@ Public Class ClassMail
             impersonatedsmtpclient.Port = Server.Port
             impersonatedsmtpclient.EnableSsl = Server.Ssl
 
-            If Server.Usr.Length + Server.Pwd.Length > 0 Then
+            If Len(Server.Usr) + Len(Server.Pwd) > 0 Then
                 ' determine client user
                 impersonatedsmtpclient.Credentials = New System.Net.NetworkCredential(Server.Usr, Server.Pwd)
-                ' send message
-                impersonatedsmtpclient.Send(mailmessage)
-                ErrorLog.Log("Message sent to " & mailmessage.To.ToString)
             End If
+            ' send message
+            impersonatedsmtpclient.Send(mailmessage)
+            ErrorLog.Log("Message sent to " & mailmessage.To.ToString)
+            impersonatedsmtpclient.Dispose()
+            mailmessage.Dispose()
         Catch ex As Exception
             ' failed to send
-            ErrorLog.Log("Failed to send email message")
+            ErrorLog.Log("Failed to send email message: " & ex.Message)
         End Try
     End Sub
 

@@ -23,7 +23,7 @@ Public Class EFolder
             Dim rRight As FileSystemAccessRule
             For Each rule In rules
                 rRight = rule
-                If (rRight.AccessControlType = AccessControlType.Deny) And (rRight.IdentityReference.Value.ToString() = "Everyone") And (rRight.FileSystemRights = FileSystemRights.ReadData) Then
+                If (rRight.AccessControlType = AccessControlType.Deny) And (rRight.IdentityReference.Value.ToString() = "Everyone") And ((rRight.FileSystemRights And FileSystemRights.ReadData) = FileSystemRights.ReadData) Then
                     ' if Everyone is denied access to read a directory, it's a given that the user cannot 
                     ' read subfolders. In other words if an "everyone group" cannot read, it is reasonable to
                     ' expect that everyone cannot.
@@ -41,7 +41,7 @@ Public Class EFolder
 
     Public Shared Function GetFilesMultipleExtensions(ByVal sFolder As String, ByVal sMasks() As String) As String()
         Try
-            Return sMasks.SelectMany(Function(f) Directory.GetFiles(sFolder, f)).ToArray()
+            Return sMasks.SelectMany(Function(f) Directory.GetFiles(sFolder, f)).Distinct().ToArray()
         Catch ex As Exception
             RaiseEvent EFError("Error in: GetFilesMultipleExtensions: " & ex.Message, ex)
             Return Nothing

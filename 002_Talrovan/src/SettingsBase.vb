@@ -326,6 +326,7 @@ Public Class SettingsBase
             ' CreateNodes fills the root in place and returns the same node, so reassigning keeps
             ' the reference unchanged.
             baseNode = CreateNodes(baseNode, vReg)
+            vReg.Close()
             Me.Tree = New TreeView
             Me.Tree.Nodes.Add(baseNode)
             Me.LV = New ListView
@@ -358,6 +359,9 @@ Public Class SettingsBase
                     vBranchNode = New TreeNode(vNextReg.Name)
 
                     For Each sStringVal In vNextReg.GetValueNames
+                        ' Binary and multi-string data have no text form here, so such a value is
+                        ' left out rather than its whole key.
+                        If TypeOf vNextReg.GetValue(sStringVal) Is Array Then Continue For
                         vBranchNode.Nodes.Add(sStringVal.ToString)
                         vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).Tag = Me 'could be empty by default
                         ' The data is stored as text, so a DWORD 5 becomes "5"; this tooltip is
@@ -369,6 +373,7 @@ Public Class SettingsBase
                         vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).SelectedImageKey = vNextReg.ToString
                     Next
                     vBranchNode = CreateNodes(vBranchNode, vNextReg)
+                    vNextReg.Close()
                     vParentNode.Nodes.Add(vBranchNode)
                 Catch secEx As Security.SecurityException
                     'cant get to something, just go on
@@ -522,7 +527,7 @@ Public Class SettingsBase
                                 ' Reg value lines quote the name and data; for the value Port with
                                 ' data 80 this gives "Port"="80", so every value is exported as a
                                 ' string.
-                                ls.Add("""" & n.Text & """" & "=" & """" & n.ToolTipText & """")
+                                ls.Add("""" & n.Text & """" & "=" & """" & n.ToolTipText.Replace("\", "\\").Replace("""", "\""") & """")
                         End Select
                     End If
                     If n.GetNodeCount(False) > 0 Then
@@ -596,6 +601,7 @@ Public Class SettingsBase
                         Else
                             Debug.Print("Setting same " & vNode.ToolTipText.ToString & " no write.")
                         End If
+                        vReg.Close()
                     End If
 
                 End If
@@ -788,6 +794,8 @@ Public Class SettingsBase
             Return True
         Catch ex As Exception
             RaiseEvent SBInsError("Error in: BackupToFile: " & ex.Message, ex)
+        Finally
+            If sOut IsNot Nothing Then sOut.Close()
         End Try
     End Function
 

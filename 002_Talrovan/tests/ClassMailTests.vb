@@ -46,11 +46,30 @@ Public Class ClassMailTests
     End Sub
 
     <Fact>
-    Public Sub SendMailSendsNothingWithoutUserAndPassword()
+    Public Sub SendMailDeliversWithoutUserAndPassword()
         oServer.Usr = ""
         oServer.Pwd = ""
         ClassMail.SendMail(NewMessage(""), oServer)
-        Assert.Empty(Directory.GetFiles(sMailFolder))
+        ClassMail.SendMail(NewMessage(""), New ClassMail.SmtpMailServer With {.Host = oServer.Host, .Port = oServer.Port})
+        Dim sMails() As String = Directory.GetFiles(sMailFolder, "*.eml")
+        Assert.Equal(2, sMails.Length)
+        Assert.All(sMails, Sub(s) Assert.Contains("X-Envelope-To: admin@lab.test", File.ReadAllText(s)))
+        Assert.All(sMails, Sub(s) Assert.DoesNotContain("X-Auth-User: lab", File.ReadAllText(s)))
+    End Sub
+
+    <Fact>
+    Public Sub SendMailLogsWhyItFailed()
+        Dim oLog As New ErrorLog("TalrovanMailTests")
+        Try
+            Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            probe.Start()
+            oServer.Port = CType(probe.LocalEndpoint, Net.IPEndPoint).Port.ToString()
+            probe.Stop()
+            ClassMail.SendMail(NewMessage(""), oServer) ' nothing listens on that port
+            Assert.Matches("\|Failed to send email message: \S", File.ReadAllText(oLog.pLogPath))
+        Finally
+            Directory.Delete(Path.GetDirectoryName(oLog.pLogPath), True)
+        End Try
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

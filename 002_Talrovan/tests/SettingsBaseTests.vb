@@ -102,6 +102,16 @@ Public Class SettingsBaseTests
     End Sub
 
     <Fact>
+    Public Sub LoadSettingsLeavesOutOnlyAValueItCannotShow()
+        Dim raw As RegistryKey = Registry.CurrentUser.CreateSubKey(BasicPath & "\OlMonitor\" & Lab & "\raw")
+        raw.SetValue("Blob", New Byte() {1, 2}) : raw.SetValue("Width", "5")
+        Dim sb As New SettingsBase With {.Source = Locs.HKCU}
+        Dim tv As TreeView = sb.LoadSettings()
+        Dim leaves = tv.Nodes.Find(raw.Name & "\Width", True).Concat(tv.Nodes.Find(raw.Name & "\Blob", True))
+        Assert.Equal({"5"}, leaves.Select(Function(n) n.ToolTipText))
+    End Sub
+
+    <Fact>
     Public Sub TreeViewToRegFileWritesRegAndIniLines()
         Dim sb As New SettingsBase
         Dim tv As TreeView = SampleTree(sb, "95", "96")
@@ -112,6 +122,10 @@ Public Class SettingsBaseTests
         Assert.Equal({"[HKCUOlMonitor]", "", "[HKCUOlMonitor" & Lab & "]", "Port=95", "Extra=x", "",
             "[HKLMOlMonitor]", "", "[HKLMOlMonitor" & Lab & "]", "Port=96", ""},
             sb.TreeViewToRegFile(tv, FileType.Ini))
+        ' Reg data is escaped as regedit writes it; ini data stays as it is.
+        AddLeaf(tv.Nodes(0).Nodes(0).Nodes(0), "Folder", "C:\Lab ""A""", sb)
+        Assert.Contains("""Folder""=""C:\\Lab \""A\""""", sb.TreeViewToRegFile(tv, FileType.Reg))
+        Assert.Contains("Folder=C:\Lab ""A""", sb.TreeViewToRegFile(tv, FileType.Ini))
     End Sub
 
     <Fact>

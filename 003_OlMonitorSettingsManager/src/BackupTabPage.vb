@@ -38,8 +38,7 @@ Public Class BackupTabPage
     Public cLab As Label
     Public txtSubFolder As TextBox
     Public Sub New()
-        ' Instances are added to the shared list and are never removed here, so every tab object
-        ' stays reachable for the life of the program.
+        ' Instances are added to the shared list and taken out again when their tab is closed.
         sColl.Add(Me)
     End Sub
     ''' <summary>
@@ -154,6 +153,7 @@ Public Class BackupTabPage
             For Each d As System.IO.DirectoryInfo In dir.GetDirectories
                 Dim branch As New TreeNode
                 branch.Tag = d.FullName
+                branch.Name = d.FullName
                 branch.Text = d.Name
 
                 ' The placeholder gives each folder an expand sign without reading its contents;
@@ -203,9 +203,9 @@ Public Class BackupTabPage
         End Try
     End Function
     ''' <summary>
-    ''' Expands every node whose Text occurs in strSearch and recurses into it, so BeforeExpand
-    ''' loads each level in turn. For "C:\Data\Logs", root "C:\" and then "Data" are expanded, and
-    ''' "Logs", the tail of the string, ends the search and is selected.
+    ''' Expands every node whose folder (Tag) lies on the path strSearch and recurses into it, so
+    ''' BeforeExpand loads each level in turn. For "C:\Data\Logs", root "C:\" and then "Data" are
+    ''' expanded, and "Logs", whose folder is the path, ends the search and is selected.
     ''' </summary>
     Public Function DrillDownToNode(ByVal Root As TreeNode, ByVal strSearch As String)
         Try
@@ -217,15 +217,13 @@ Public Class BackupTabPage
             Dim nNode As TreeNode
 
             For Each nNode In Root.Nodes
-                If InStr(strSearch, nNode.Text) Then
+                If nNode.Tag IsNot Nothing AndAlso (strSearch & IO.Path.DirectorySeparatorChar).StartsWith(nNode.Tag & IO.Path.DirectorySeparatorChar) Then
                     If myFof = False Then nNode.Expand()
-                    ' InStr has already found the Text inside strSearch, so it is never longer
-                    ' than the path and the start index is never negative.
-                    If strSearch.Substring(strSearch.Length - nNode.Text.Length, nNode.Text.Length) = nNode.Text Then
+                    If nNode.Tag = strSearch Then
                         myFof = True
-                        ' Find looks nodes up by their Name key across the whole tree and returns
-                        ' an array.
-                        Dim fil() As TreeNode = mTree.Nodes.Find(nNode.Text, True)
+                        ' Find looks nodes up by their Name key, the folder path that BeforeExpand
+                        ' gives each node, across the whole tree and returns an array.
+                        Dim fil() As TreeNode = mTree.Nodes.Find(nNode.Tag, True)
 
                         If fil Is Nothing Then Exit For
                         ' Selecting a node raises AfterSelect, which saves LastPath and updates
@@ -339,6 +337,7 @@ Public Class BackupTabPage
     Friend Sub cmdCloseTab_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
 
+            sColl.Remove(Me)
             Dim ss As ToolStripButton = sender
             Dim tt As TabPage = ss.Tag
             If TypeOf tt.Tag Is SettingsBase Then
@@ -357,7 +356,7 @@ Public Class BackupTabPage
             End If
             Dim sBase As SettingsBase = tt.Tag
             Dim i As Integer
-            For i = 1 To SettingsBase.SetCol.Count - 1
+            For i = 1 To SettingsBase.SetCol.Count
                 Dim xBase As SettingsBase = SettingsBase.SetCol.Item(i)
                 If xBase.Name = sBase.Name Then
                     SettingsBase.SetCol.Remove(i)

@@ -82,9 +82,9 @@ Public Class EListView
     Try
 
       Dim sExtns As String() = Split(sFileMask, ",")
-      ' Fewer than two comma-separated entries falls back to the Masks property, e.g. "*.xml"
-      ' alone gives upper bound 0, so Masks is used instead.
-      If (sExtns.GetUpperBound(0) <= 0) Then
+      ' Without a mask (Nothing or "") the Masks property is used instead; "*.xml" alone lists
+      ' only that mask.
+      If (sFileMask = Nothing) Then
         sExtns = Split(Masks, ",")
       End If
 
@@ -136,7 +136,7 @@ Public Class EListView
       End If
 
 
-      item = New ListViewItem(sFilePathName.Substring(sf.LastIndexOf("\") + 1))
+      item = New ListViewItem(sFilePathName.Substring(sFilePathName.LastIndexOf("\") + 1))
       item.Tag = sFilePathName
 
       item.SubItems.Add(File.GetLastWriteTime(sFilePathName).ToString)

@@ -129,10 +129,10 @@ Public Class ETreeView
 
 
     ''' <summary>
-    ''' Walks the loaded tree toward strSearch. Each child whose text occurs anywhere in the path is
-    ''' expanded and selected, and the walk recurses into it until a child's text ends the path. For
+    ''' Walks the loaded tree toward strSearch. Each child whose folder (Tag) lies on the path is
+    ''' expanded and selected, and the walk recurses into it until a child's folder is the path. For
     ''' example, "C:\Data\Logs" from root "C:\" expands "Data", recurses into it, and then stops at
-    ''' "Logs".
+    ''' "Logs"; a folder "C:\Logs" is not on that path.
     ''' </summary>
     Public Function DrillDownToNode(ByRef Root As TreeNode, ByVal strSearch As String)
         Dim ColLength As Integer
@@ -155,16 +155,14 @@ Public Class ETreeView
             ' Expanding a child fires BeforeExpand, which puts its real subfolders in place before
             ' the recursion below reads them.
             For Each Field In rNode.Nodes
-                If InStr(strSearch, Field.Text) Then
+                If Field.Tag IsNot Nothing AndAlso (strSearch & IO.Path.DirectorySeparatorChar).StartsWith(Field.Tag & IO.Path.DirectorySeparatorChar) Then
                     If (Not bFound = True) Then
                         Field.Expand()
                         treeV.Select()
                         treeV.SelectedNode = Field
                     End If
 
-                    ' InStr already found the text inside the path, so the text is never longer
-                    ' than the path and the Substring start is never negative.
-                    If strSearch.Substring(strSearch.Length - Field.Text.Length, Field.Text.Length) = Field.Text Then
+                    If Field.Tag = strSearch Then
                         bFound = True
                         Dim aFields() As TreeNode
                         aFields = treeV.Nodes.Find(Field.Text, True)
@@ -271,7 +269,7 @@ Public Class ETreeView
     ''' Rebuilds the full path by prepending parent texts up to the root, then raises
     ''' FolderNavigated, which also updates CurrentFolder.
     ''' </summary>
-    Private Sub treeVDrives_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles treeV.AfterSelect
+    Private Sub treeVDrives_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
         Try
             If sender Is Nothing Then
                 RaiseEvent ETreeMessage("Sender was nothing")

@@ -43,7 +43,7 @@ Public Class ExplorerTabPage
 
 #Region "Global Collection"
     ''' <summary>
-    ''' Every instance adds itself here on construction; closing a tab does not take it out.
+    ''' Every instance adds itself here on construction; closing its tab takes it out.
     ''' </summary>
     Public Shared sColl As New List(Of ExplorerTabPage)
 #End Region
@@ -140,10 +140,10 @@ Public Class ExplorerTabPage
                 If sMasks.Contains(b.Text) Then
                     If b.Checked = False Then
                         b.Checked = True
-                        ' Checked buttons get the normal colour only when they change state;
-                        ' unchecked ones are darkened every time.
-                        b.BackColor = Color.FromKnownColor(KnownColor.Control)
                     End If
+                    ' Checked buttons get the normal colour and unchecked ones are darkened every
+                    ' time, also when a click has already changed the button's state.
+                    b.BackColor = Color.FromKnownColor(KnownColor.Control)
                 Else
                     If b.Checked = True Then
                         b.Checked = False
@@ -203,6 +203,7 @@ Public Class ExplorerTabPage
 
             Dim bSender As ToolStripButton = CType(sender, ToolStripButton)
             Dim ExpTP As ExplorerTabPage = CType(bSender.Tag, ExplorerTabPage)
+            sColl.Remove(ExpTP)
             Dim etPage As TabPage = ExpTP.mExplorerTabPage
 
             If TypeOf etPage.Tag Is SettingsBase Then
@@ -228,7 +229,7 @@ Public Class ExplorerTabPage
             Dim pSetting As SettingsBase = CType(etPage.Tag, SettingsBase)
 
             Dim i As Integer
-            For i = 1 To SettingsBase.SetCol.Count - 1
+            For i = 1 To SettingsBase.SetCol.Count
 
                 Dim pSet As SettingsBase = CType(SettingsBase.SetCol.Item(i), SettingsBase)
                 If pSet.Name = pSetting.Name Then

@@ -182,14 +182,14 @@ Module INIAccess
             dbSource.Save()
 
             ' First check: reads the value back from the in-memory Nini configuration.
-            If dbSource.Configs(sSection).Get(sKey).Trim <> sVal.Trim Then
+            If dbSource.Configs(sSection.Trim).Get(sKey.Trim).Trim <> sVal.Trim Then
                 RaiseEvent INIAlert("NINI check: failed to write value: " & sVal & " to item: " & sKey)
                 Return False
             End If
 
             ' Second check: an independent read through GetPrivateProfileString, with Nothing as
             ' the default, so a missing key comes back as "" and fails the comparison.
-            If INIRead(sFile, sSection, sKey, vbNullString).Trim <> sVal.Trim Then
+            If INIRead(sFile, sSection.Trim, sKey.Trim, vbNullString).Trim <> sVal.Trim Then
                 RaiseEvent INIAlert("INI read check: failed to write value: " & sVal & " to item: " & sKey)
                 Return False
             End If

@@ -564,7 +564,7 @@ Public Class OlMonitorSettingsManager
     Private Sub cmdEditSettings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEditSettings.Click
         Try
 
-            Dim tv1 As TreeView
+            Dim tv1 As TreeView = Me.tv1
             Debug.Print(sl1.Text)
             Debug.Print("OlMonsetman: " & Application.LocalUserAppDataPath.ToString & "\" & Application.ProductVersion.ToString)
             For Each n1 As TreeNode In tv1.Nodes
@@ -582,9 +582,9 @@ Public Class OlMonitorSettingsManager
     ''' </summary>
     Private Sub cmdBrowseFiles_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdBrowseFiles.Click
         Try
-            Dim etp1 As New ExplorerTabPage
+            Dim etp1 As ExplorerTabPage
             etp1 = TabPageFactory.MakeBrowseTab(tb1, TabPageFactory.TabType.ExplorerView, "Browse files", Me, "*.reg,*.ini,*.tx*", "Double-click a backup file to restore settings", "Import", "Close tab")
-            etp1.eTView.treeV.SelectedNode.EnsureVisible()
+            etp1.eTView.treeV.SelectedNode?.EnsureVisible()
             AddHandler etp1.EListView1.ListItemDoubleClicked, AddressOf BrowseListViewItemDoubleClicked
             AddHandler etp1.ETPButtonClicked, AddressOf cButton_Click
         Catch Ex As Exception
@@ -614,7 +614,7 @@ Public Class OlMonitorSettingsManager
 
     Private Sub cmdHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdHelp.Click
         ' Opens the online manual with the system's default handler for the address.
-        Process.Start("http:\\www.manuals.example\ManualOLMonitorSettingsManager\index.htm")
+        Process.Start("http://www.manuals.example/ManualOLMonitorSettingsManager/index.htm")
     End Sub
 
     ''' <summary>
@@ -737,8 +737,8 @@ Public Class OlMonitorSettingsManager
     Private Sub ListView_AfterLabelEdit(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LabelEditEventArgs)
         Try
             ' e.Label is Nothing when the edit is cancelled or left unchanged, so nothing is
-            ' marked in that case.
-            If e.Label = Nothing Then
+            ' marked in that case; an emptied value ("") is a change.
+            If e.Label Is Nothing Then
                 Debug.Print("Nothing changed.")
                 Exit Sub
             End If

@@ -5,11 +5,11 @@ Public Class PanelFactory
     Public Shared Event PFError(ByVal sMsg As String, ByRef ex As Exception)
 
     ''' <summary>
-    ''' The Handles clause subscribes only when a PanelFactory instance is created, so errors raised
-    ''' by the shared MakeSettingsPanel reach this dialog only while such an instance exists. Only
-    ''' the message is shown; the exception is not passed on.
+    ''' Being Shared, it is subscribed without any PanelFactory instance, so errors raised by the
+    ''' shared MakeSettingsPanel reach this dialog. Only the message is shown; the exception is not
+    ''' passed on.
     ''' </summary>
-    Public Sub PFErrorHandler(ByVal sMsg As String, ByRef ex As Exception) Handles Me.PFError
+    Public Shared Sub PFErrorHandler(ByVal sMsg As String, ByRef ex As Exception) Handles Me.PFError
         Talrovan.HandledExceptionManager.ShowDialog(sMsg, "Unknown", "Notifiy")
     End Sub
 

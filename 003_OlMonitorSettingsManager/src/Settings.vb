@@ -128,7 +128,7 @@ Public Class SettingsPanel
                     ' Only an index above 0 triggers the rewrite. A backslash at position 0, or no
                     ' backslash at all, falls to the Else branch and keeps the source text
                     ' unchanged.
-                    newtext = tn.Text.Substring(sourcepBase.Text.IndexOf("\"))
+                    newtext = tn.Text.Substring(tn.Text.IndexOf("\"))
                     newtext = fnTn.Text.Substring(0, fnTn.Text.IndexOf("\")) & newtext
 
                 Else
@@ -248,8 +248,9 @@ Public Class SettingsPanel
                         newNode.Tag = newsb
                     End If
                     ' Restarting at tn, not at pBase, makes the next pass climb from the leaf
-                    ' again and find the next missing level below newNode.
-                    Dim recpBase = RecurCreate(newNode, tn, tn, sb)
+                    ' again and find the next missing level below newNode; once the copy is tn's
+                    ' own, Nothing ends the recursion.
+                    Dim recpBase = RecurCreate(newNode, If(pBase Is tn, Nothing, tn), tn, sb)
                     Return recpBase
 
 

@@ -152,6 +152,7 @@ Public Class SettingsFromFILE
                     vFileList.Add(tmpVar)
                 End If
             Loop
+            vReg.Close()
 
             'create the new roots
             Dim ndFromLocMachine As New TreeNode(HKLM)
@@ -185,8 +186,8 @@ Public Class SettingsFromFILE
             Dim ndCurrentRoot As TreeNode
             ' A line-by-line state machine. A known header switches ndCurrentRoot, the version
             ' header is ignored, and every other line becomes a value under the last matched
-            ' section. Lines before the first known header are dropped. Lines under an unlisted
-            ' header stay with the previously matched section.
+            ' section. Lines before the first known header are dropped, and so are lines under an
+            ' unlisted header.
             For i As Integer = 0 To vFileList.Count - 1
                 Dim str As String = vFileList(i)
                 ' is the begining the static reg beginning ?
@@ -226,13 +227,14 @@ Public Class SettingsFromFILE
                         ndCurrentRoot = ndRoot
                     Case "[HKEY_LOCAL_MACHINE\Software\BasicScript Program Settings\OlMonitor\TATS]"
                         ndCurrentRoot = ndRoot4
-                    ' A value line with no "=" makes Substring(0, -1) throw, and that stops the
-                    ' whole load through the Catch. Example: "Path"="C:\\x" gives the text Path
-                    ' and the tooltip C:\\x, because escaped backslashes are not unescaped. The
-                    ' node's Name becomes the section path, a backslash, then Path.
+                    ' A line with no "=" (a wrapped hex continuation) is skipped. Example:
+                    ' "Path"="C:\\x" gives the text Path and the tooltip C:\x, as quoted data loses
+                    ' its quotes and escapes, and dword:0000000a gives 10. The node's Name becomes
+                    ' the section path, a backslash, then Path.
                     Case Else
+                        If str.StartsWith("[") Then ndCurrentRoot = Nothing
                         'else add a node into the ndCurrentRoot
-                        If ndCurrentRoot Is Nothing Then
+                        If ndCurrentRoot Is Nothing OrElse str.IndexOf("=") < 0 Then
                         Else
                             ' add a settings object as the NodeTag that references to this settings file
                             ndCurrentRoot.Tag = Me
@@ -241,7 +243,14 @@ Public Class SettingsFromFILE
                             'for the nodetag
                             ndTmp.Tag = Me
                             'The value of the item is the tooltip (after the equals sign)
-                            ndTmp.ToolTipText = str.Substring(str.IndexOf("=") + 1).Replace("""", "")
+                            Dim strData As String = str.Substring(str.IndexOf("=") + 1)
+                            If strData.Length > 1 AndAlso strData.StartsWith("""") AndAlso strData.EndsWith("""") Then
+                                ndTmp.ToolTipText = Text.RegularExpressions.Regex.Replace(strData.Substring(1, strData.Length - 2), "\\([\\""])", "$1")
+                            ElseIf strData.StartsWith("dword:") Then
+                                ndTmp.ToolTipText = Convert.ToInt32(strData.Substring(6), 16).ToString
+                            Else
+                                ndTmp.ToolTipText = strData
+                            End If
                             ' the name of the node (used to reference it when we reload ) is the current node with the PREVIOUS node
                             ' this should be a simple way to indicate which node we want to update (if you change a child and the parent, you can at least know what parent & child its part of)
                             ndTmp.Name = ndCurrentRoot.Text & "\" & ndTmp.Text
@@ -268,8 +277,8 @@ Public Class SettingsFromFILE
             If ndRootC4.Nodes.Count > 0 Then ndRootCU.Nodes.Add(ndRootC4)
             If ndRootC5.Nodes.Count > 0 Then ndRootCU.Nodes.Add(ndRootC5)
             ' And for whatever node that has SD words
-            If ndRootLM.Nodes.Count > 1 Then ndFromLocMachine.Nodes.Add(ndRootLM)
-            If ndRootCU.Nodes.Count > 1 Then ndFromCurrentUser.Nodes.Add(ndRootCU)
+            If ndRootLM.Nodes.Count > 0 Then ndFromLocMachine.Nodes.Add(ndRootLM)
+            If ndRootCU.Nodes.Count > 0 Then ndFromCurrentUser.Nodes.Add(ndRootCU)
 
             'Attach the treeNode to the (overloaded) treeview in the setbase
             Me.Tree = New TreeView
@@ -343,6 +352,7 @@ Public Class SettingsFromFILE
                             Else
                                 Debug.Print("Setting same " & nd.ToolTipText.ToString & " no write.")
                             End If
+                            vReg.Close()
                         End If
                     Else
                         'name was blank

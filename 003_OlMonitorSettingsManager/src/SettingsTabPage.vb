@@ -18,7 +18,7 @@ Public Class SettingsTabPage
     Public mToolStrip As ToolStrip
     Public mForm As OlMonitorSettingsManager
     ''' <summary>
-    ''' Instances are added by the constructor; no code here removes them.
+    ''' Instances are added by the constructor and removed when their tab is closed.
     ''' </summary>
     Public Shared sColl As New List(Of SettingsTabPage)
 
@@ -167,9 +167,8 @@ Public Class SettingsTabPage
         Try
             Dim lvX As ListView
             Dim tnX As TreeNode
-            ' In VB, comparing a string with Nothing is also true for an empty string, so clearing
-            ' a value to empty is handled the same as a cancelled edit.
-            If e.Label = Nothing Then
+            ' e.Label is Nothing when the edit is cancelled; a value cleared to empty is a change.
+            If e.Label Is Nothing Then
                 Debug.Print("Nothing changed.")
                 Exit Sub
             End If
@@ -249,6 +248,8 @@ Public Class SettingsTabPage
                 End If
             Next
             mForm.Settings.Remove(sb)
+            mForm.SplitContainers.Remove(mSplitter)
+            sColl.Remove(Me)
             sb = Nothing
             ' Disposing the page removes it from its TabControl.
             mTbp.Dispose()

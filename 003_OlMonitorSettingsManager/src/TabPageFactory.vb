@@ -21,7 +21,7 @@ Public Class TabPageFactory
     ''' Shows only the message text in the dialog; the exception object passed with the event is not
     ''' forwarded.
     ''' </summary>
-    Sub ETreeErrorHandler(ByVal sMsg As String, ByRef ex As Exception) Handles Me.TPFError
+    Shared Sub ETreeErrorHandler(ByVal sMsg As String, ByRef ex As Exception) Handles Me.TPFError
         Talrovan.HandledExceptionManager.ShowDialog(sMsg, "Unknown", "Notifiy")
     End Sub
 
@@ -260,12 +260,12 @@ Public Class TabPageFactory
 
             sc.Dock = DockStyle.Fill
             sc.Name = tabP.Name.ToString
-            OlMonitorSettingsManager.SplitContainers.Add(sc)
 
-            ' A Nothing tree means there is no data, so the page is never added. The split
-            ' container has already been registered in SplitContainers by then.
+            ' A Nothing tree means there is no data, so the page is never added and its split
+            ' container is not registered in SplitContainers.
             Dim mTree As TreeView = CU.LoadSettings()
             If mTree Is Nothing Then Return Nothing
+            OlMonitorSettingsManager.SplitContainers.Add(sc)
             '--------------------------------------------
             '   Add this tab page to the tab control if we made it and had data
             '--------------------------------------------

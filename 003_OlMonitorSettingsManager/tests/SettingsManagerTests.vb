@@ -167,6 +167,10 @@ Public Class SettingsManagerTests
         F.cmdLoadSettings.PerformClick()
         Assert.Equal("HKCU,HKLM,INI", TabTexts)
         Assert.Contains("Already have a tab named: INI", F.sl1.Text)
+        ' Copying the whole INI tab opens its panel on that tab, not in the missing INI's container.
+        F.tb1.SelectedTab = GetTab("INI")
+        F.cmdMoveSettings.PerformClick()
+        Assert.Same(GetTab("INI"), F.gbLv.Parent.Parent.Parent)
         Assert.Equal("", dlg.All)
     End Sub
     <Fact>
@@ -184,6 +188,18 @@ Public Class SettingsManagerTests
         F.cmdOpenBackupFile.PerformClick()
         Assert.Equal("Invalid filetype", F.sl1.Text)
         Assert.Equal(2, F.tb1.TabCount)
+
+        ' A file with one section, a wrapped hex value, escaped text, a dword and another key's value.
+        WriteFile(sRoot & "/one.reg", "Windows Registry Editor Version 5.00", "",
+                  "[HKEY_CURRENT_USER\software\basicscript program settings\olmonitor\options]",
+                  """Bin""=hex:01,02,\", "  03,04", """Path""=""C:\\Data \""new\""""", """Count""=dword:0000000a", "",
+                  "[HKEY_CURRENT_USER\software\basicscript program settings\olmonitor\lab]", """Extra""=""x""")
+        dlg.FileToOpen = sRoot & "/one.reg"
+        F.cmdOpenBackupFile.PerformClick()
+        Assert.Equal("C:\Data ""new""", Leaf("one.reg", "Path", "options").ToolTipText)
+        Assert.Equal("10", Leaf("one.reg", "Count", "options").ToolTipText)
+        Assert.Null(Leaf("one.reg", "Extra", "options"))
+        Assert.Equal("", dlg.All)
     End Sub
 
     <Fact>
@@ -199,11 +215,15 @@ Public Class SettingsManagerTests
         Assert.Equal("Purple", n.ToolTipText)
         Assert.Equal(Color.Red, n.BackColor)
         Assert.Equal(Color.Red, lv.Items(0).BackColor)
+        EditValue("HKCU", "Color", "")
+        Assert.Equal("", n.ToolTipText)
         Assert.Equal("", dlg.All)
     End Sub
 
     <Fact>
     Public Sub Job05_CopyValueMarksTargetsAndCreatesAMissingBranch()
+        Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor\Options", True).SetValue("Sub\Val", "s")
+        Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor\User", True).SetValue("Sub\Size", "t")
         Open()
         F.cmdLoadSettings.PerformClick()
         dlg.FileToOpen = sRoot & "/backup.reg"
@@ -227,6 +247,13 @@ Public Class SettingsManagerTests
         Dim made As TreeNode = Leaf("HKLM", "Size", "user")
         Assert.Equal("10", made.ToolTipText)
         Assert.StartsWith("HKEY_LOCAL_MACHINE", made.Parent.Text)
+        ' A value name may hold a backslash, beside a present key or below a made one.
+        CopyValue("HKCU", "Sub\Val", "options", sHKLM)
+        CopyValue("HKCU", "Sub\Size", "user", "backup.reg")
+        Dim lm As SettingsBase = CType(GetTab("HKLM").Tag, SettingsBase)
+        Dim bk As SettingsBase = CType(GetTab("backup.reg").Tag, SettingsBase)
+        Assert.Equal("s", lm.FindNode("\options\Sub\Val", lm.Tree.Nodes).ToolTipText)
+        Assert.Equal("t", bk.FindNode("\user\Sub\Size", bk.Tree.Nodes).ToolTipText)
         Assert.Equal("", dlg.All)
     End Sub
 
@@ -264,10 +291,14 @@ Public Class SettingsManagerTests
         Assert.Equal("Pink", RegValue(Registry.LocalMachine, "Options", "Color"))
         Assert.Equal("Green", RegValue(Registry.CurrentUser, "Options", "Color"))
         Assert.Contains("Color=Silver", File.ReadAllText(sIni))
+        ' A Nini write of names with spaces around them is checked under the same trimmed names.
+        Assert.True(INIAccess.NiniWrite(sIni, " HKCUOlMonitorOptions ", " Color ", "Gray"))
+        Assert.Contains("Color = Gray", File.ReadAllText(sIni))
     End Sub
     <Fact>
     Public Sub Job08_BackupToFolderWritesEachCheckedLocation()
         Settings.PathHistory = sRoot & ",," : Settings.Save()
+        Directory.CreateDirectory(sRoot & "/data/logs") : Directory.CreateDirectory(sRoot & "/logs/old")
         Open()
         F.cmdLoadSettings.PerformClick()
         dlg.FileToOpen = sRoot & "/backup.reg"
@@ -290,6 +321,11 @@ Public Class SettingsManagerTests
         Assert.Contains("Color=White", File.ReadAllText(sDir & "/OlMon.ini"))
         Assert.False(File.Exists(sDir & "/HKEY_LOCAL_MACHINE.reg"))
         Assert.Contains("Green", File.ReadAllText(sDir & "/backup.reg"))
+        ' Drilling down selects the folder of the path itself, not a sibling that shares its name.
+        For Each n As TreeNode In btp.mTree.Nodes
+            btp.DrillDownToNode(n, sRoot & "/data/logs")
+        Next
+        Assert.Equal(sRoot & "/data/logs", btp.mTree.SelectedNode.Tag)
         Assert.Equal("", dlg.All)
     End Sub
 
@@ -298,6 +334,7 @@ Public Class SettingsManagerTests
         WriteFile(sRoot & "/notes.txt", "x")
         WriteFile(sRoot & "/data.dat", "x")
         WriteFile(sRoot & "/old.ini", "[HKCUOlMonitorOptions]", "Color=Gold")
+        Directory.CreateDirectory(sRoot & "/data/logs") : Directory.CreateDirectory(sRoot & "/logs/old")
         Settings.LastPath = sRoot : Settings.Save()
         Open()
         F.cmdBrowseFiles.PerformClick()
@@ -308,7 +345,8 @@ Public Class SettingsManagerTests
         etp.cMaskButtons.First(Function(b) b.Text = "*.tx*").PerformClick()
         Assert.Equal("backup.reg,old.ini", names())
         etp.cMaskButtons.First(Function(b) b.Text = "*.*").PerformClick()
-        Assert.Contains("data.dat", names())
+        Assert.Equal("backup.reg,data.dat,notes.txt,old.ini", names())
+        Assert.Equal(Color.FromKnownColor(KnownColor.Control), etp.cMaskButtons.First(Function(b) b.Text = "*.*").BackColor)
 
         lv.Items.Cast(Of ListViewItem).First(Function(i) i.Text.EndsWith("backup.reg")).Selected = True
         GetType(Control).GetMethod("OnDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(lv, {EventArgs.Empty})
@@ -317,6 +355,31 @@ Public Class SettingsManagerTests
         lv.Items.Cast(Of ListViewItem).First(Function(i) i.Text.EndsWith("old.ini")).Selected = True
         etp.cButton1.PerformClick()
         Assert.Contains("Color=Gold", File.ReadAllText(sIni))
+        ' A single mask of the caller's own, and a file given by its bare name, shown by name.
+        etp.EListView1.ListFolder(sRoot, "*.ini")
+        Assert.Equal("old.ini", names())
+        etp.EListView1.PopListViewWithFiles({"notes.txt"}, sRoot)
+        Assert.Equal("notes.txt", lv.Items(0).Text)
+
+        ' A new browse tab opens at the saved folder, not at a sibling that shares its name; a
+        ' folder picked there is reported once, and closing the tab lets go of it.
+        Settings.LastPath = sRoot & "/data/logs" : Settings.Save()
+        F.cmdBrowseFiles.PerformClick()
+        Dim etp2 As ExplorerTabPage = ExplorerTabPage.sColl.Last
+        Assert.Equal(sRoot & "/data/logs", etp2.eTView.treeV.SelectedNode.Tag)
+        Dim nNavigated As Integer = 0
+        AddHandler etp2.eTView.FolderNavigated, Sub() nNavigated += 1
+        etp2.eTView.treeV.SelectedNode = etp2.eTView.treeV.SelectedNode.Parent
+        Assert.Equal(1, nNavigated)
+        etp2.cButton2.PerformClick()
+        Assert.DoesNotContain(etp2, ExplorerTabPage.sColl)
+        ' With no saved folder nothing is selected, and the tab still gets its buttons' handlers.
+        Settings.LastPath = "" : Settings.Save()
+        F.cmdBrowseFiles.PerformClick()
+        Dim etp3 As ExplorerTabPage = ExplorerTabPage.sColl.Last
+        etp3.cButton2.PerformClick()
+        Assert.DoesNotContain(etp3, ExplorerTabPage.sColl)
+        Assert.DoesNotContain("cmdBrowseFiles", dlg.All)
     End Sub
 
     <Fact>
@@ -333,12 +396,21 @@ Public Class SettingsManagerTests
         Assert.Equal(1, panel.clbCopyKey.Items.Count)
         F.cmdBackupToFile.PerformClick()
         Assert.Equal(2, BackupTabPage.sColl.Last.clbCopyKey.Items.Count)
+        ' Closing the backup tab lets go of it; INI opened again takes the copy-whole-tab panel.
+        Dim btp As BackupTabPage = BackupTabPage.sColl.Last
+        btp.mToolStrip.Items(0).PerformClick()
+        Assert.DoesNotContain(btp, BackupTabPage.sColl)
+        F.cmdLoadSettings.PerformClick()
+        F.tb1.SelectedTab = GetTab("INI")
+        F.cmdMoveSettings.PerformClick()
+        Assert.Same(GetTab("INI"), F.gbLv.Parent.Parent.Parent)
         Assert.Equal("", dlg.All)
     End Sub
 
     <Fact>
     Public Sub Job11_BackallStartBacksUpAllThreeLocationsAndCloses()
         Settings.LastPath = sRoot : Settings.Save()
+        Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor\Options", True).SetValue("Path", "C:\OlMon ""x""")
         RunProgram("backall")
         Dim sDir As String = sRoot & "/" & Now.Month & "_" & Now.Day & "_" & Now.Year
         Assert.StartsWith("Backed up: Settings backup to: " & sRoot & "\" & Now.Month, dlg.All)
@@ -350,9 +422,11 @@ Public Class SettingsManagerTests
         ' Changed values come back from that backup, each to its own key.
         Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor", True).SetValue("Version", "9.9.9")
         Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor\Options", True).SetValue("Color", "Changed")
+        Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor\Options", True).SetValue("Path", "Changed")
         RunProgram("/r", sDir & "/HKEY_CURRENT_USER.reg", "x")
         Assert.Equal("1.5.0", CStr(Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor").GetValue("Version")))
         Assert.Equal("Blue", RegValue(Registry.CurrentUser, "Options", "Color"))
+        Assert.Equal("C:\OlMon ""x""", RegValue(Registry.CurrentUser, "Options", "Path"))
         Assert.Null(Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor\Options").GetValue("Version"))
     End Sub
 
@@ -394,6 +468,8 @@ Public Class SettingsManagerTests
         ' It keeps its window open until it is closed.
         Assert.False(explorer.WaitForExit(2000))
         explorer.Kill()
+        ' The hidden edit-settings button only writes diagnostics.
+        F.cmdEditSettings.PerformClick()
         Assert.Equal("", dlg.All)
         F.ExitToolStripMenuItem.PerformClick()
         Assert.True(F.IsDisposed OrElse Not F.Visible)

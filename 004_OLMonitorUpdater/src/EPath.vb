@@ -245,6 +245,7 @@ Public Class EPath
             Dim regkey As RegistryKey = SettingsBase.GetOlMonitorRegKey("\OlMonitor\FileLocations", GetSettingsRoot, "Dorlafen")
             If regkey IsNot Nothing Then
                 Dim sReg As String = CStr(regkey.GetValue("UserSessionsLocation"))
+                regkey.Close()
                 ' An empty or absent UserSessionsLocation gives Nothing, not an empty string.
                 If sReg <> "" Then
                     Return sReg
@@ -354,7 +355,7 @@ Public Class EPath
             If str <> "" Then
                 Return str
             End If
-            str = CStr(&H26)
+            str = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles)
             If str <> "" Then
                 Return str
             End If
@@ -377,6 +378,7 @@ Public Class EPath
             If sString Is Nothing OrElse sString.Trim = Nothing Then
                 Dim regkey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\User Shell Folders")
                 sString = CStr(regkey.GetValue("Common Documents"))
+                regkey.Close()
             End If
             Debug.Print(sString)
             Return sString
@@ -398,6 +400,7 @@ Public Class EPath
             If sString Is Nothing OrElse sString.Trim = Nothing Then
                 Dim regkey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\User Shell Folders")
                 sString = CStr(regkey.GetValue("Common Desktop"))
+                regkey.Close()
             End If
             Debug.Print(sString)
             Return sString

@@ -122,11 +122,11 @@ Module INIAccess
             sourceIni.Save()
 
             'check on saved value
-            If Not sourceIni.Configs(sSection).Get(sKey).Trim = sVal.Trim Then
+            If Not sourceIni.Configs(sSection.Trim).Get(sKey.Trim).Trim = sVal.Trim Then
                 RaiseEvent INIAlert("NINI check: failed to write value: " & sVal & " to item: " & sKey)
                 Return False
             End If
-            If Not INIRead(sFile, sSection, sKey, Nothing).Trim = sVal.Trim Then
+            If Not INIRead(sFile, sSection.Trim, sKey.Trim, Nothing).Trim = sVal.Trim Then
                 RaiseEvent INIAlert("INI read check: failed to write value: " & sVal & " to item: " & sKey)
                 Return False
             End If

@@ -153,7 +153,9 @@ Public Class SettingsFromINI : Inherits SettingsBase
                 If fileA.Item(index).IndexOf("[") >= 0 AndAlso Not fileA.Item(index).IndexOf("HK") < 0 Then
                     Dim vNode As ETreeNode
                     Dim nKey As String = fileA.Item(index)
-                    vNode = CreateNodeFromIniHeader(nKey.ToString(), nColl)
+                    vNode = CreateNodeFromIniHeader(nKey.Trim(), nColl)
+                    ' A line that names no HKLM or HKCU branch gets no node and is skipped.
+                    If vNode Is Nothing Then Continue For
                     ' CreateNodeFromIniHeader hands back an existing root when the header's
                     ' hive is already present, so this check keeps each root in nColl only
                     ' once.
@@ -517,6 +519,7 @@ Public Class SettingsFromINI : Inherits SettingsBase
         End Try
     End Function
     Private Shared Function GetRegKeyFromIniBranch(ByVal sBranchName As String, ByVal lBranch As List(Of String)) As RegistryKey
+        Dim RegSource As RegistryKey = Nothing
         Try
             'This handles creating a branch then writing to it the key data
 
@@ -526,20 +529,25 @@ Public Class SettingsFromINI : Inherits SettingsBase
             '***
 
             Dim newBranch As String = "HKEY_CURRENT_USER\Software\BasicScript Program Settings".Substring("HKEY_CURRENT_USER".Length + 1) & "\" & OlMonitorWindowTitle + "\Temp"
-            ' The key is opened writable, or created if absent, and values from earlier calls
-            ' that are not overwritten stay in it. The caller receives the open key and is
-            ' responsible for closing it.
-            Dim RegSource As RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(newBranch, True)
+            ' The key is opened writable, or created if absent, and the values of earlier calls
+            ' are removed from it. The caller receives the open key and is responsible for
+            ' closing it.
+            RegSource = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(newBranch, True)
             If RegSource Is Nothing Then
                 RegSource = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(newBranch)
             End If
+            For Each sOld As String In RegSource.GetValueNames
+                RegSource.DeleteValue(sOld)
+            Next
             For Each s As String In lBranch
-                ' Every line must contain "=". The name is the text before the first "=", and
-                ' the rest is stored as a REG_SZ value.
+                ' A line without "=", such as a comment, is skipped. The name is the text before
+                ' the first "=", and the rest is stored as a REG_SZ value.
+                If s.IndexOf("=") < 0 Then Continue For
                 RegSource.SetValue(s.Substring(0, s.IndexOf("=")), s.Substring(s.IndexOf("=") + 1), RegistryValueKind.String)
             Next
             Return RegSource
         Catch ex As Exception
+            If RegSource IsNot Nothing Then RegSource.Close()
             RaiseEvent SSFIError("Error in: GetRegKeyFromIniBranch: " & ex.Message, ex)
         End Try
     End Function

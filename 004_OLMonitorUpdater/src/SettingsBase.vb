@@ -229,6 +229,7 @@ Public Class SettingsBase
             End If
             ' The Object returned by GetValue is converted to String implicitly.
             Dim q As String = registryKey.GetValue(sKeyName)
+            registryKey.Close()
             Return q
         Catch ex As Exception
             RaiseEvent SBError("Error in: GetOlMonitorRegValue: " & ex.Message, ex)
@@ -412,6 +413,7 @@ Public Class SettingsBase
             Debug.Print("SetOlMonitorRegValue: prev val for " & sKeyName & "-" & prevVal & ". New: " & sVal)
             rightModKey.SetValue(sKeyName, sVal)
             prevVal = rightModKey.GetValue(sKeyName)
+            rightModKey.Close()
             If prevVal = sVal Then Return True
             RaiseEvent SBError("SetOlMonitorRegValue setting did not stick.", New Exception)
             Debug.Print("SetOlMonitorRegValue: possible fail to set key: " & sKeyName)
@@ -569,6 +571,7 @@ Public Class SettingsBase
                     End If
                 End If
             End If
+            Return RegKey IsNot Nothing
         Catch ex As Exception
             RaiseEvent SBError("Error in: MakeOlMonRegBranchIfNotExist: " & ex.Message, ex)
         End Try
@@ -605,6 +608,7 @@ Public Class SettingsBase
             parentNode.Text = registryKey.Name
 
             parentNode = CreateNodes(parentNode, registryKey)
+            registryKey.Close()
             Tree = New TreeView
             Tree.Nodes.Add(parentNode)
 
@@ -642,12 +646,16 @@ Public Class SettingsBase
                     Dim KeyVal As String
                     For Each KeyVal In _RegSubKey.GetValueNames
 
+                        ' Binary and multi-string data have no text form here, so such a value is
+                        ' left out rather than its whole key.
+                        If TypeOf _RegSubKey.GetValue(KeyVal) Is Array Then Continue For
                         treeNode.Nodes.Add(KeyVal.ToString)
                         treeNode.Nodes(treeNode.Nodes.Count - 1).Tag = Me
                         treeNode.Nodes(treeNode.Nodes.Count - 1).ToolTipText = _RegSubKey.GetValue(KeyVal.ToString)
                         treeNode.Nodes(treeNode.Nodes.Count - 1).Name = _RegSubKey.ToString & "\" & KeyVal.ToString
                         treeNode.Nodes(treeNode.Nodes.Count - 1).SelectedImageKey = _RegSubKey.ToString
                     Next
+                    _RegSubKey.Close()
                     ' Add the node to the parent node 
                     vParentNode.Nodes.Add(treeNode)
                 Catch _SecurityException As System.Security.SecurityException
@@ -742,7 +750,7 @@ Public Class SettingsBase
                 Return str
             End If
             'Used as a last ditch if for some reason the above won't work.
-            str = 38 'CSIDL_PROGRAM_FILES;
+            str = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) 'CSIDL_PROGRAM_FILES;
             If str <> "" Then
                 Return str
             End If
@@ -766,6 +774,7 @@ Public Class SettingsBase
                 Dim registryKey As Microsoft.Win32.RegistryKey = _
                         Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\User Shell Folders")
                 sVal = registryKey.GetValue("Common Documents")
+                registryKey.Close()
             End If
             Debug.Print(sVal)
 
@@ -845,9 +854,10 @@ Public Class SettingsBase
             If Not sFullPath.Contains(sFilename) Then sFullPath = sFullPath & "\" & sFilename
             If Directory.Exists(sFolder) Then
                 If Not Directory.Exists(Path.GetDirectoryName(sFullPath)) Then
-                    ' A file occupying the name of the needed directory is deleted so the
-                    ' directory can be created.
+                    ' A file occupying the name of the needed directory is deleted, once the user
+                    ' agrees, so the directory can be created.
                     If File.Exists(Path.GetDirectoryName(sFullPath)) Then
+                        If MessageBox.Show("File " & Path.GetDirectoryName(sFullPath) & " already exists. Delete it to make a folder?", "File exists", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.No Then Return False
                         File.Delete(Path.GetDirectoryName(sFullPath))
                     End If
                     Directory.CreateDirectory(Path.GetDirectoryName(sFullPath))
@@ -864,10 +874,10 @@ Public Class SettingsBase
                     End If
                 End If
             Else
-                Directory.CreateDirectory(sFolder)
+                Directory.CreateDirectory(Path.GetDirectoryName(sFullPath))
             End If
 
-            Dim ls As New List(Of String)
+            Dim ls As List(Of String)
             Select Case FileType
                 Case FileType.Ini
                     ls = TreeViewToRegFile(Me.Tree, FileType)
@@ -962,7 +972,7 @@ Public Class SettingsBase
                         Case FileType.Ini
                             ls.Add(nd.Text & "=" & nd.ToolTipText)
                         Case FileType.Reg
-                            ls.Add("""" & nd.Text & """=""" & nd.ToolTipText & """")
+                            ls.Add("""" & nd.Text & """=""" & nd.ToolTipText.Replace("\", "\\").Replace("""", "\""") & """")
                     End Select
                 End If
                 ' A blank line is added before descending into a key whose first child is itself a
@@ -1017,12 +1027,12 @@ Public Class SettingsBase
                     If par.Location = Locs.FILE Or par.Location = Locs.INI Then Exit Sub 'ini settings writes are done at program exit so that defaults don't compete with updates until then - revisit
 
                     Dim vReg As Microsoft.Win32.RegistryKey
-                    If Not nd.Name.IndexOf(HKLM) < 0 Then
+                    If Not nd.Name.IndexOf(HKLM, StringComparison.OrdinalIgnoreCase) < 0 Then
                         vReg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey( _
-                        nd.SelectedImageKey.Substring(nd.SelectedImageKey.IndexOf("Software")), True)
+                        nd.SelectedImageKey.Substring(nd.SelectedImageKey.IndexOf("Software", StringComparison.OrdinalIgnoreCase)), True)
                     Else
                         vReg = Microsoft.Win32.Registry.CurrentUser.OpenSubKey( _
-                        nd.SelectedImageKey.Substring(nd.SelectedImageKey.IndexOf("Software")), True)
+                        nd.SelectedImageKey.Substring(nd.SelectedImageKey.IndexOf("Software", StringComparison.OrdinalIgnoreCase)), True)
                     End If
                     If vReg Is Nothing Then
                         Debug.Print("WriteNode: vReg nothing")

@@ -1,7 +1,7 @@
 Imports System.Security.Cryptography
 <Serializable()>
 Public Class SetupFiles
-    Public SFiles As Generic.List(Of SetupFile)
+    Public SFiles As New Generic.List(Of SetupFile)
     Public Event SFileErr(ByVal sMsg As String, ByRef ex As Exception)
     Public Function IsDupeSetupFile(ByVal SetFile As SetupFile) As Boolean
         If SFiles Is Nothing Then Return False

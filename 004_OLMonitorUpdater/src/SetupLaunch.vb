@@ -18,7 +18,7 @@ Public Class SetupLaunch
                 Return False
             End If
             Dim pr As New ProcessStartInfo
-            If ExePath IsNot Nothing AndAlso ExePath <> "" Then
+            If sExePath Is Nothing OrElse sExePath = "" Then
                 pr.FileName = ExePath
             Else
                 pr.FileName = sExePath
@@ -28,10 +28,11 @@ Public Class SetupLaunch
             pr.Arguments = sArguments
             RaiseEvent SLLog("Launch: " & pr.FileName & pr.Arguments)
             pr.UseShellExecute = True
-            Dim cmd As New Process
-            cmd.StartInfo = pr
-            cmd.Start()
-            cmd.WaitForExit()
+            Using cmd As New Process
+                cmd.StartInfo = pr
+                cmd.Start()
+                cmd.WaitForExit()
+            End Using
             RaiseEvent SLLog("Apparent launch success")
             Return True
         Catch ex As Exception

@@ -92,6 +92,7 @@ Public Class TimedNotify
                 AndAlso DateDiff("s", LastDialogTime, Now) < TimedNotifyInterval Then
 
                 Me.Response = Windows.Forms.DialogResult.Cancel
+                If Timer1.Enabled Then bDialogOpen = False  ' it marked itself open above
                 Timer1.Enabled = False
                 Me.Close()
             End If

@@ -72,9 +72,10 @@ Public Class UpdateDownload
                 Next
                 sTempLoc = sFile
             End If
-            Dim DLWeb As New WebClient()
-            DLWeb.Headers.Add("User-Agent", "Mozilla/4.0 (compatible; MSIE 8.0)")
-            DLWeb.DownloadFile(New Uri(sUrl), sTempLoc)
+            Using DLWeb As New WebClient()
+                DLWeb.Headers.Add("User-Agent", "Mozilla/4.0 (compatible; MSIE 8.0)")
+                DLWeb.DownloadFile(New Uri(sUrl), sTempLoc)
+            End Using
             If IO.File.Exists(sTempLoc) Then
                 LastDownLoadedFileName = sTempLoc
                 Return True
@@ -111,9 +112,10 @@ Public Class UpdateDownload
                 Next
                 sTempLoc = sFile
             End If
-            Dim DLWeb As New WebClient()
-            DLWeb.Headers.Add("User-Agent", "Mozilla/4.0 (compatible; MSIE 8.0)")
-            DLWeb.DownloadFile(New Uri(sUrl), sTempLoc)
+            Using DLWeb As New WebClient()
+                DLWeb.Headers.Add("User-Agent", "Mozilla/4.0 (compatible; MSIE 8.0)")
+                DLWeb.DownloadFile(New Uri(sUrl), sTempLoc)
+            End Using
             If IO.File.Exists(sTempLoc) Then
                 LastDownLoadedFileName = sTempLoc
                 Return True

@@ -334,7 +334,7 @@ Public Class fUpdateMain
                 ' Just update it
             Else
                 ' Make decision, update?
-                If sCurVersion < sLatest Then
+                If CompareVersions(sCurVersion, sLatest) < 0 Then
 
                     LogBox("New version is available")
 
@@ -365,9 +365,10 @@ Public Class fUpdateMain
                                              vbCrLf & "(You can still cancel the install after downloading)",
                                              DialogResult.Cancel)
 
-                        o.ShowDialog()
+                        If Not o.IsDisposed Then o.ShowDialog()
                         If o.Response = DialogResult.Cancel Then
                             LogBox("Update cancelled")
+                            o.Dispose()
                             o = Nothing
                             Exit Sub
                         Else
@@ -399,7 +400,8 @@ Public Class fUpdateMain
                                              " is up-to-date.",
                                              DialogResult.OK)
 
-                        o.ShowDialog()
+                        If Not o.IsDisposed Then o.ShowDialog()
+                        o.Dispose()
                         o = Nothing
 
 
@@ -451,7 +453,8 @@ Public Class fUpdateMain
                                              DialogResult.OK)
                         o.OkButtonText = "Yes"
                         o.CancelButtonText = "No"
-                        o.ShowDialog()
+                        If Not o.IsDisposed Then o.ShowDialog()
+                        o.Dispose()
                         If o.Response = DialogResult.OK Then
                             LogBox("Unable to retrieve OL Monitor version from registry, will attempt install")
                             Return UPDATEOL
@@ -516,7 +519,8 @@ Public Class fUpdateMain
                 Else
                     Dim o As New TimedNotify(5, "Unable to get new version number from server.",
                                              DialogResult.OK)
-                    o.ShowDialog()
+                    If Not o.IsDisposed Then o.ShowDialog()
+                    o.Dispose()
 
                 End If
 
@@ -533,7 +537,8 @@ Public Class fUpdateMain
                 Else
                     Dim o As New TimedNotify(5, "Unable to get new version number from XML document.",
                                              DialogResult.OK)
-                    o.ShowDialog()
+                    If Not o.IsDisposed Then o.ShowDialog()
+                    o.Dispose()
                 End If
             End If
 
@@ -547,6 +552,13 @@ Public Class fUpdateMain
         End Try
 
 
+    End Function
+
+    Private Function CompareVersions(sVer1 As String, sVer2 As String) As Integer
+        ' Compares part by part (1.10 is newer than 1.9) when both are versions, else as text
+        Dim v1, v2 As Version
+        If Version.TryParse(sVer1, v1) AndAlso Version.TryParse(sVer2, v2) Then Return v1.CompareTo(v2)
+        Return StrComp(sVer1, sVer2)
     End Function
 
 
@@ -577,6 +589,7 @@ Public Class fUpdateMain
 
                 Else
                     o.ShowDialog()
+                    o.Dispose()
                     If o.Response = DialogResult.Cancel Then
                         LogBox("Updating cancelled.")
                         Exit Sub
@@ -721,6 +734,7 @@ Public Class fUpdateMain
 
         Catch ex As Exception
             RaiseEvent OUError("Error in: EvalDownloadedFile: " & ex.Message, ex)
+            Return sFilePath
         End Try
     End Function
 
@@ -866,7 +880,7 @@ Public Class fUpdateMain
             ' We must start with selected version descending until we get
             ' to the version of current install.  Overrides are allowed
 
-            If sCurVer > sVselected Then
+            If CompareVersions(sCurVer, sVselected) > 0 Then
                 bOverRide = True
                 sOverRide = "YOUR CURRENT VERSION IS NEWER THAN THIS FILE, DISPLAYING ALL VERSIONS HISTORY: " &
                     vbCrLf & sHistTxt
@@ -896,12 +910,12 @@ Public Class fUpdateMain
 
                                 End If
                                 ' Start of our history
-                                If sVer.ToLower.Trim > sCurVer.ToLower.Trim Then
+                                If CompareVersions(sVer.ToLower.Trim, sCurVer.ToLower.Trim) > 0 Then
                                     Debug.Print(s)
                                     bCapture = True
                                 End If
                                 ' End of our history
-                                If sVer.ToLower.Trim > sVselected.ToLower.Trim Then
+                                If CompareVersions(sVer.ToLower.Trim, sVselected.ToLower.Trim) > 0 Then
                                     Debug.Print(s)
                                     bCapture = False
                                 End If
@@ -1029,7 +1043,7 @@ Public Class fUpdateMain
 
     Private Sub cmdHelp_Click(sender As Object, e As EventArgs) Handles cmdHelp.Click
         Try
-            Process.Start("http:\\www.vendor.example\Home\Support")
+            Process.Start("http://www.vendor.example/Home/Support")
         Catch ex As Exception
             RaiseEvent OUError("Error in: cmdHelp_Click: " & ex.Message, ex)
         End Try

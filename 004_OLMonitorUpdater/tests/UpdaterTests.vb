@@ -16,6 +16,7 @@ Public Class UpdaterTests
         Dim sf As New SetupFiles With {.SFiles = New List(Of SetupFile)}
         sf.AddFile(kept, "1.5.1")
         sf.AddFile(dupe, "1.5.1")
+        Assert.Equal("0", New SetupFiles().AddFile(kept, "1.5.1"))
         sf.SFiles.Add(New SetupFile With {.FilePath = Downloads & "\Ol_MonitorVIM (2).exe", .FileName = "Ol_MonitorVIM (2).exe", .MD5 = "gone", .Version = "1.5.0"})
         Settings.SetupFiles = sf
         Settings.SettingUpgradeNeeded = True
@@ -91,6 +92,9 @@ Public Class UpdaterTests
         Form.TabControl1.SelectedTab = Form.tpControls
         Form.cmdCheckForUpdate.PerformClick()
         Assert.Equal({"Your current version: 1.5.2 is up-to-date."}, Dialogs)
+        ' The same message again at once is not shown, and leaves the window and later dialogs working.
+        Form.cmdCheckForUpdate.PerformClick()
+        Assert.Single(Dialogs)
 
         ' No installed version: it offers a fresh install (answered No).
         Installed(Nothing)
@@ -98,6 +102,11 @@ Public Class UpdaterTests
         Form.cmdCheckForUpdate.PerformClick()
         Assert.Equal("Error getting OlMonitor version from registry." & vbCrLf & "Do you want to download latest version?", Dialogs(1))
         Assert.Contains("> Unable to retrieve OL Monitor version from registry", Log)
+
+        ' Versions compare part by part: 1.5.10 is newer than the feed's 1.5.2.
+        Installed("1.5.10")
+        Form.cmdCheckForUpdate.PerformClick()
+        Assert.Equal("Your current version: 1.5.10 is up-to-date.", Dialogs.Last())
 
         ' With /n the program writes a notification instead, and ends.
         Installed("1.4.4")
@@ -149,6 +158,14 @@ Public Class UpdaterTests
         Assert.True(Form.rtbChangeView.Visible)
         Assert.False(Form.lvVersions.Visible)
         Assert.False(File.Exists(Downloads & "\History.txt"))
+        ' Versions compare part by part: 1.4.10 lies between 1.4.4 and 1.5.0, and 1.10.0 is newer than 1.5.1.
+        Installed("1.4.10")
+        Form.cmdVersionHistory.PerformClick()
+        Assert.Equal({"2020-06-05 (1.5.0)", "Notifications in the message bar.", "2020-11-20 (1.5.1)", "Settings backup to an INI file."},
+                     Form.rtbChangeView.Lines.Where(Function(l) l <> ""))
+        Installed("1.10.0")
+        Form.cmdVersionHistory.PerformClick()
+        Assert.StartsWith("YOUR CURRENT VERSION IS NEWER THAN THIS FILE", Form.rtbChangeView.Text)
 
         Installed("1.5.2")
         Form.cmdVersionHistory.PerformClick()
@@ -160,6 +177,10 @@ Public Class UpdaterTests
         Assert.False(Form.rtbChangeView.Visible)
         Form.cmdInstallVersion.PerformClick()
         Assert.EndsWith("Ol_MonitorVIM.exe args: ", SetupRuns().Single())
+        ' The path asked for is launched, whatever ExePath holds.
+        File.Copy(setup, Downloads & "\other.exe")
+        Assert.True((New SetupLaunch With {.ExePath = setup}).Launch(Downloads & "\other.exe"))
+        Assert.EndsWith("other.exe args: ", SetupRuns()(1))
     End Sub
 
     <Fact>
