@@ -348,7 +348,7 @@ Public Class SettingsBase
         Dim sKeyName As String
         Dim vBranchNode As TreeNode
         Dim vNextReg As RegistryKey
-        Dim sStringVal As String
+        Dim sValueName As String
 
         Try
             For Each sKeyName In vRegKey.GetSubKeyNames()
@@ -358,16 +358,16 @@ Public Class SettingsBase
                     vNextReg = vRegKey.OpenSubKey(sKeyName, RegistryKeyPermissionCheck.Default, Security.AccessControl.RegistryRights.ExecuteKey)
                     vBranchNode = New TreeNode(vNextReg.Name)
 
-                    For Each sStringVal In vNextReg.GetValueNames
+                    For Each sValueName In vNextReg.GetValueNames
                         ' Binary and multi-string data have no text form here, so such a value is
                         ' left out rather than its whole key.
-                        If TypeOf vNextReg.GetValue(sStringVal) Is Array Then Continue For
-                        vBranchNode.Nodes.Add(sStringVal.ToString)
+                        If TypeOf vNextReg.GetValue(sValueName) Is Array Then Continue For
+                        vBranchNode.Nodes.Add(sValueName.ToString)
                         vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).Tag = Me 'could be empty by default
                         ' The data is stored as text, so a DWORD 5 becomes "5"; this tooltip is
                         ' what WriteNode writes back and what the exports print.
-                        vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).ToolTipText = vNextReg.GetValue(sStringVal.ToString)
-                        vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).Name = vNextReg.ToString & "\" & sStringVal.ToString
+                        vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).ToolTipText = vNextReg.GetValue(sValueName.ToString)
+                        vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).Name = vNextReg.ToString & "\" & sValueName.ToString
                         ' SelectedImageKey holds the owning key path, not an image; WriteNode cuts
                         ' the subkey path from it.
                         vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).SelectedImageKey = vNextReg.ToString
@@ -810,7 +810,7 @@ Public Class SettingsBase
         'http://msdn.microsoft.com/en-us/library/microsoft.visualbasic.devices.computer.filesystem.copyfile.aspx
         'so just used old vb function
         'presupposes: all date on files will be new, perfect ever same time case
-        Dim daRepl As String
+        Dim sCopyName As String
         Dim sRoot As String
         Dim sFile As String
         Dim sExt As String
@@ -828,15 +828,15 @@ Public Class SettingsBase
             ' The limit is inclusive, so iCopyLimit 10 gives slots 0 to 10; for OlMon.ini with
             ' "OSMBk" the first free one of OlMon_OSMBk0.ini to OlMon_OSMBk10.ini wins.
             For i = 0 To iCopyLimit
-                daRepl = sNewName & CStr(i) & sExt
-                If Not IO.File.Exists(sRoot & "\" & daRepl) Then
-                    sOldName = daRepl
+                sCopyName = sNewName & CStr(i) & sExt
+                If Not IO.File.Exists(sRoot & "\" & sCopyName) Then
+                    sOldName = sCopyName
                     Exit For
                 Else
                     If sOldName = "" Then
-                        sOldName = daRepl
-                    ElseIf FileDateTime(sRoot & "\" & daRepl) < FileDateTime(sRoot & "\" & sOldName) Then
-                        sOldName = daRepl
+                        sOldName = sCopyName
+                    ElseIf FileDateTime(sRoot & "\" & sCopyName) < FileDateTime(sRoot & "\" & sOldName) Then
+                        sOldName = sCopyName
                     Else
 
                     End If
