@@ -46,7 +46,7 @@ Public Class SettingsFromINI
   Public Sub New(Optional strFileLoc As String = "")
 
     ' Marks this base as INI-backed; WriteNode stops on bases whose Source is 0 or 1.
-    Source = 2
+    Source = Locs.INI
 
     If strFileLoc = "" Then
       strFileLoc = GetINIFileLoc()
@@ -267,7 +267,7 @@ Public Class SettingsFromINI
       Dim sBase As SettingsBase = aNode.Tag
       ' Exit Sub here and below ends the loop at this level only; a recursive caller continues
       ' with its next sibling.
-      If sBase.Source = 0 Or sBase.Source = 1 Then
+      If sBase.Source = Locs.HKCU Or sBase.Source = Locs.HKLM Then
         Exit Sub
       End If
 
