@@ -362,12 +362,12 @@ Public Class SettingsBase
                         ' Binary and multi-string data have no text form here, so such a value is
                         ' left out rather than its whole key.
                         If TypeOf vNextReg.GetValue(sValueName) Is Array Then Continue For
-                        vBranchNode.Nodes.Add(sValueName.ToString)
+                        vBranchNode.Nodes.Add(sValueName)
                         vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).Tag = Me 'could be empty by default
                         ' The data is stored as text, so a DWORD 5 becomes "5"; this tooltip is
                         ' what WriteNode writes back and what the exports print.
-                        vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).ToolTipText = vNextReg.GetValue(sValueName.ToString)
-                        vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).Name = vNextReg.ToString & "\" & sValueName.ToString
+                        vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).ToolTipText = vNextReg.GetValue(sValueName)
+                        vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).Name = vNextReg.ToString & "\" & sValueName
                         ' SelectedImageKey holds the owning key path, not an image; WriteNode cuts
                         ' the subkey path from it.
                         vBranchNode.Nodes(vBranchNode.Nodes.Count - 1).SelectedImageKey = vNextReg.ToString
@@ -592,7 +592,7 @@ Public Class SettingsBase
                     Else
                         ' Comparing ToString text means a DWORD 5 and the tooltip "5" count as
                         ' equal, so unchanged values cause no write.
-                        If vReg.GetValue(vNode.Text) Is Nothing OrElse vReg.GetValue(vNode.Text).ToString <> CStr(vNode.ToolTipText.ToString) Then
+                        If vReg.GetValue(vNode.Text) Is Nothing OrElse vReg.GetValue(vNode.Text).ToString <> vNode.ToolTipText.ToString Then
                             If vReg.GetValue(vNode.Text) Is Nothing Then
                             Else
                                 Debug.Print("Overwriting: " & vReg.GetValue(vNode.Text).ToString & " with: " & vNode.ToolTipText.ToString)
