@@ -9,7 +9,7 @@ Public Class UpdaterTests
     Inherits UpdaterTest
 
     <Fact>
-    Sub Job1_OpensUpgradesListsEarlierSetupFilesAndWritesItsVersion()
+    Sub OpensUpgradesListsEarlierSetupFilesAndWritesItsVersion()
         Dim kept = Downloads & "\Ol_MonitorVIM.exe", dupe = Downloads & "\Ol_MonitorVIM (1).exe"
         File.WriteAllText(kept, "setup 1.5.1")
         File.WriteAllText(dupe, "setup 1.5.1")
@@ -38,7 +38,7 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Sub Job2_EachSwitchTakesEffect()
+    Sub EachSwitchTakesEffect()
         Open("/s", "/h", "/i")
         Assert.Contains("> Silent install option", Log)
         Assert.Contains("> Hide updator option", Log)
@@ -58,7 +58,7 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Sub Job2_ForbiddenPairOrUnknownSwitchShowsTheMessageAndExits()
+    Sub ForbiddenPairOrUnknownSwitchShowsTheMessageAndExits()
         Dim sOut = Environment.GetEnvironmentVariable("UPDATER_TEST_OUT")
         If sOut IsNot Nothing Then
             ' The run inside a second runner: the program ends that process.
@@ -71,7 +71,7 @@ Public Class UpdaterTests
         End If
         Dim out = Path.Combine(Downloads, "dialogs.txt")
         Dim psi As New ProcessStartInfo("mono", """" & Environment.GetCommandLineArgs()(0) & """ """ & GetType(UpdaterTests).Assembly.Location &
-            """ -noshadow -method OLMonitorUpdater.Tests.UpdaterTests.Job2_ForbiddenPairOrUnknownSwitchShowsTheMessageAndExits")
+            """ -noshadow -method OLMonitorUpdater.Tests.UpdaterTests.ForbiddenPairOrUnknownSwitchShowsTheMessageAndExits")
         psi.UseShellExecute = False
         psi.RedirectStandardOutput = True
         psi.EnvironmentVariables("UPDATER_TEST_OUT") = out
@@ -86,7 +86,7 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Sub Job3_CheckComparesTheInstalledWithTheFeedVersion()
+    Sub CheckComparesTheInstalledWithTheFeedVersion()
         Installed("1.5.2")
         Open()
         Form.TabControl1.SelectedTab = Form.tpControls
@@ -116,7 +116,7 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Sub Job4_UpdateDownloadsKeepsOneCopyPerMd5AndLaunchesTheSetup()
+    Sub UpdateDownloadsKeepsOneCopyPerMd5AndLaunchesTheSetup()
         File.WriteAllText(Downloads & "\Ol_MonitorVIM.exe", "an older setup")
         Installed("1.4.4")
         Open("/s")
@@ -142,7 +142,7 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Sub Job5_VersionsTabShowsHistoryInstallsAndHides()
+    Sub VersionsTabShowsHistoryInstallsAndHides()
         Dim setup = Downloads & "\Ol_MonitorVIM.exe"
         Call New Net.WebClient().DownloadFile("http://downloads.example/Ol_MonitorVIM.exe", setup)
         Settings.SetupFiles = New SetupFiles With {.SFiles = New List(Of SetupFile)}
@@ -184,7 +184,7 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Sub Job6_BrowsedOrTypedFolderIsTheDownloadFolderAcrossRestarts()
+    Sub BrowsedOrTypedFolderIsTheDownloadFolderAcrossRestarts()
         Dim browsed = Directory.CreateDirectory(Path.Combine(Downloads, "browsed")).FullName
         Dim typed = Directory.CreateDirectory(Path.Combine(Downloads, "typed")).FullName
         Open()
@@ -205,7 +205,7 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Sub Job7_PauseTabPausesAndResumesAutomaticChecks()
+    Sub PauseTabPausesAndResumesAutomaticChecks()
         Open()
         Dim mouseUp = GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance)
         Form.Timer1.Enabled = True
@@ -225,7 +225,7 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
-    Sub Job8_HelpIsSeenAndItsErrorIsReportedWhileTheUpdaterKeepsRunning()
+    Sub HelpIsSeenAndItsErrorIsReportedWhileTheUpdaterKeepsRunning()
         Installed("1.5.2")
         Open()
         Form.TabControl1.SelectedTab = Form.tpControls
