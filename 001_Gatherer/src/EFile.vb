@@ -74,9 +74,7 @@ Public Class Efile
       ' later is still hashed.
       If mMd5 = "" Then
         If TheFile Is Nothing Then Return ""
-        Dim strMd5 As String = getFileMd5()
-
-        mMd5 = strMd5
+        mMd5 = getFileMd5()
       End If
 
       Return mMd5
@@ -97,8 +95,7 @@ Public Class Efile
     ' An empty path leaves TheFile and Root unset, so Md5 returns empty and the folders default to
     ' bare \Dupes and \Unzipped.
     If FilePath = "" Then Exit Sub
-    Dim f As New FileInfo(FilePath)
-    TheFile = f
+    TheFile = New FileInfo(FilePath)
     Root = sRoot
   End Sub
 End Class

@@ -155,7 +155,7 @@ Public Class SettingsFromFILE
             ' another key's header are skipped.
             For intCounter As Integer = 0 To strReg.Count - 1
                 Dim temRegLine As String = strReg.Item(intCounter)
-                Dim strTemReadLine As String = temRegLine.ToString
+                Dim strTemReadLine As String = temRegLine
                 ' Key names ignore case (Mono writes them in lower case): a header in another case
                 ' is read as the section's own.
                 For Each vSection As TreeNode In {vFromCUMain, vFromCUOptions, vFromCUSettings, vFromCUStatus, vFromCUUser, vFromCUFileLocs, vFromCUTATS, vFromLMMain, vFromLMOptions, vFromLMSettings, vFromLMStatus, vFromLMUser, vFromLMFileLocs, vFromLMTATS}

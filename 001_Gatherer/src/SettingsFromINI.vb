@@ -337,8 +337,7 @@ nextNode:
 
   'used to retrieve the inifileloc
   Public Shared Function GetINIFileLoc() As String
-    Dim str As String = Path.GetINIFileLoc()
-    Return str
+    Return Path.GetINIFileLoc()
   End Function
 
   'reads every non-blank line of the ini
