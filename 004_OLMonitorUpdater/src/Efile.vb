@@ -88,8 +88,7 @@ Public Class Efile
     Public Sub New(ByVal FilePath As String, sRoot As String)
         ' An empty path leaves both TheFile and Root unset.
         If FilePath = "" Then Exit Sub
-        Dim nfoThisFile As New IO.FileInfo(FilePath)
-        TheFile = nfoThisFile
+        TheFile = New IO.FileInfo(FilePath)
         Root = sRoot
     End Sub
 

@@ -431,8 +431,7 @@ Public Class SettingsFromINI : Inherits SettingsBase
     End Function
 
     Public Shared Function SIGetINIFileLoc() As String
-        Dim strINIFile As String = EPath.GetINIFileLoc()
-        Return strINIFile
+        Return EPath.GetINIFileLoc()
     End Function
     ''' <summary>
     ''' Returns every non-blank line untrimmed and in file order. It returns Nothing for an
@@ -512,8 +511,7 @@ Public Class SettingsFromINI : Inherits SettingsBase
     Private Overloads Shared Function GetRegBranchFromINI(ByVal sBranchName As String, ByVal lIniFile As List(Of String)) As RegistryKey
         Try
             Dim lBranch As List(Of String) = GetBranchList(sBranchName, lIniFile)
-            Dim branchKey As RegistryKey = GetRegKeyFromIniBranch(sBranchName, lBranch)
-            Return branchKey
+            Return GetRegKeyFromIniBranch(sBranchName, lBranch)
         Catch ex As Exception
             RaiseEvent SSFIError("Error in: GetRegBranchFromINI: " & ex.Message, ex)
         End Try
@@ -605,7 +603,6 @@ Public Class SettingsFromINI : Inherits SettingsBase
 
             'Everything after the OlMonitor key
             sBranchName = sRegKeyName.Substring(sRegKeyName.IndexOf(OlMonitorWindowTitle) + OlMonitorWindowTitle.Length)
-            sBranchName = sBranchName
             If sBranchName.StartsWith("\") Then sBranchName = sBranchName.Substring(1)
 
             'Add to the beginning

@@ -452,8 +452,7 @@ Public Class SettingsBase
             If registryKey Is Nothing Then
                 Return "" ' it is an OM without properly added reg
             End If
-            Dim q As String = registryKey.GetValue("Version")
-            Return q
+            Return registryKey.GetValue("Version")
         Catch ex As Exception
             RaiseEvent SBError("Error in GetOlMonitorVersion: " & ex.Message, ex)
         End Try

@@ -31,8 +31,7 @@ Public Class UpdateDownload
             If IO.Directory.Exists(my_downloadFolderDir) Then
                 Return my_downloadFolderDir
             End If
-            my_downloadFolderDir = GetDLFolderDll()
-            Return my_downloadFolderDir
+            Return GetDLFolderDll()
 
         Catch ex As Exception
             RaiseEvent UDError("Error in: GetDownloadsFolder: " & ex.Message, ex)

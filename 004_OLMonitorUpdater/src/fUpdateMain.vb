@@ -699,12 +699,10 @@ Public Class fUpdateMain
             SFile.Version = sVersion
 
             If My.Settings.SetupFiles Is Nothing Then
-                Dim sfs As New SetupFiles
-                My.Settings.SetupFiles = sfs
+                My.Settings.SetupFiles = New SetupFiles
             End If
             If My.Settings.SetupFiles.SFiles Is Nothing Then
-                Dim lsf As New List(Of SetupFile)
-                My.Settings.SetupFiles.SFiles = lsf
+                My.Settings.SetupFiles.SFiles = New List(Of SetupFile)
             End If
 
             ' Default, keep the downloaded file
