@@ -110,14 +110,14 @@ Public Class TimedNotify
                 ' the fifth tick closes with DefaultResponse. A Timeout of zero or less closes on
                 ' the first tick.
                 Timeout -= 1
-                If Timeout <= CLng(0) Then
+                If Timeout <= 0 Then
                     Me.Response = DefaultResponse
                     bDialogOpen = False
                     Timer1.Enabled = False
                     Me.Close()
                 Else
                     lblTimeout.Text = Timeout
-                    If Timeout <= CLng(2) Then
+                    If Timeout <= 2 Then
                         Me.BringToFront()
                     End If
                 End If
