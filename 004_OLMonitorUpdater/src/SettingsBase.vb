@@ -590,9 +590,9 @@ Public Class SettingsBase
             Dim sBranch As String = "Software\BasicScript Program Settings"
 
             Select Case Source
-                Case 0
+                Case Locs.HKCU
                     registryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(sBranch)
-                Case 1
+                Case Locs.HKLM
                     registryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(sBranch)
                 Case Else
                     Debug.Print("Needed overload here")
