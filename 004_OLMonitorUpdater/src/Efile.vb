@@ -22,8 +22,8 @@ Public Class Efile
         Dim computedHash As Byte()
         Dim bytesToHash As Byte()
         bytesToHash = IO.File.ReadAllBytes(filePath)
-        Dim x As New Security.Cryptography.MD5CryptoServiceProvider()
-        computedHash = x.ComputeHash(bytesToHash)
+        Dim md5Provider As New Security.Cryptography.MD5CryptoServiceProvider()
+        computedHash = md5Provider.ComputeHash(bytesToHash)
         Return Convert.ToBase64String(computedHash)
     End Function
 

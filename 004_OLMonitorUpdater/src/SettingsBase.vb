@@ -334,16 +334,16 @@ Public Class SettingsBase
             ' same section.
             If sRegPath.Contains("WOW6432Node") Then sRegPath = sRegPath.Replace("WOW6432Node\", "")
             Dim sRet As String
-            Dim sHive As String, sSw As String, sBs As String, sRln As String
+            Dim sHive As String, sProgram As String, sBranch As String, sSection As String
 
             sHive = sLoc
             Dim sSplit As String() = Split(sRegPath, "\")
             Debug.Print(sSplit(0))
-            sSw = sSplit(2)
-            sBs = sSplit(3)
+            sProgram = sSplit(2)
+            sBranch = sSplit(3)
 
-            sRln = sHive & sSw & sBs
-            GetINISectionFromRegPath = sRln
+            sSection = sHive & sProgram & sBranch
+            GetINISectionFromRegPath = sSection
         Catch ex As Exception
             RaiseEvent SBError("Error in: GetINISectionFromRegPath: " & ex.Message, ex)
         End Try

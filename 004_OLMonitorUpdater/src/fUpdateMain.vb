@@ -836,10 +836,10 @@ Public Class fUpdateMain
         ' Launches selected version
         Try
             ' Find out selected and launch it
-            Dim sXpath As String = lvVersions.SelectedItems(0).SubItems(2).Text
+            Dim sSetupPath As String = lvVersions.SelectedItems(0).SubItems(2).Text
 
             Dim SLaunch As New SetupLaunch
-            SLaunch.Launch(sXpath, "")
+            SLaunch.Launch(sSetupPath, "")
 
         Catch ex As Exception
             RaiseEvent OUError("Error in: ListviewLaunchSelectedVersion: " & ex.Message, ex)
