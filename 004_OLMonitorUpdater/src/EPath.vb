@@ -347,7 +347,7 @@ Public Class EPath
         Try
             ' The x86 variable is tried first, so a 64-bit system yields the 32-bit Program Files
             ' folder; where that variable is absent, PROGRAMFILES is used.
-            Dim str As String = Environment.GetEnvironmentVariable("PROGRAMFILES" & "(X86)")
+            Dim str As String = Environment.GetEnvironmentVariable("PROGRAMFILES(X86)")
             If str <> "" Then
                 Return str
             End If
