@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports Microsoft.Win32
 Imports OLMonitor_Updater
 
-' One test per job of the Updater, through its window; the update server stand-in must be running
+' The Updater's tests through its window; the update server stand-in must be running
 ' (stubs/updateserver/serve.sh start).
 Public Class UpdaterTests
     Inherits UpdaterTest
