@@ -5,8 +5,7 @@ Public Class ErrorLog
 
     Public Shared Function GetFormattedTime() As String
         Try
-            Dim strTime As String = "|" & Format(Now, "hh:mm MM/dd") & "|"
-            GetFormattedTime = strTime
+            GetFormattedTime = "|" & Format(Now, "hh:mm MM/dd") & "|"
         Catch ex As Exception
             Return ""
         End Try
