@@ -116,8 +116,8 @@ Public Class Path
     ''' HKCU\\Sunquest\OlMonitor or HKLM\\Sunquest\OlMonitor
     ''' </summary>
     Public Shared Function GetSettingsRoot() As SettingsBase.Locs
-        Dim sRoot As String
-        Dim sRootFromSessionFileIni As String
+        Dim sSessionFile As String
+        Dim sRootFromHKCU As String
         Dim sItem As String
 
         ' Picks INI when the session file sets UseProfiles to true, HKCU when the HKCU
@@ -127,8 +127,8 @@ Public Class Path
             'Prefer the commands in the enviroment file session file, namely UseProfiles=true/false
             'This new method is necessary now that we have trials of OlMonitor v3.9+
 
-            sRoot = GetPathToOlMonitorSessionFile()
-            sItem = SettingsFromINI.ProfileGetItem("Session Settings", "UseProfiles", "", sRoot)
+            sSessionFile = GetPathToOlMonitorSessionFile()
+            sItem = SettingsFromINI.ProfileGetItem("Session Settings", "UseProfiles", "", sSessionFile)
             ' ToLower makes True and TRUE match too; any other value, empty included, falls
             ' through to the registry check.
             If sItem.ToLower = "true" Then
@@ -137,10 +137,10 @@ Public Class Path
             End If
 
             'Try HKCU and HKLM.
-            sRootFromSessionFileIni = SettingsBase.GetOlMonitorRegValue("Settings", "Root", Locs.HKCU, "Sunquest")
+            sRootFromHKCU = SettingsBase.GetOlMonitorRegValue("Settings", "Root", Locs.HKCU, "Sunquest")
 
-            Debug.Print("Root string from HKCU was: " & sRootFromSessionFileIni)
-            If sRootFromSessionFileIni = Constants.HKCU Then
+            Debug.Print("Root string from HKCU was: " & sRootFromHKCU)
+            If sRootFromHKCU = Constants.HKCU Then
                 Return Locs.HKCU
             End If
 
@@ -367,16 +367,16 @@ Public Class Path
             ' Same steps as GetCommonDocumentsFolder, but with the common desktop identifier and
             ' the Common Desktop registry value as fallback.
             Dim iReturnCode As Integer = SHGetFolderPath(Nothing, CSIDL_COMMON_DESKTOPDIRECTORY, Nothing, 0, path)
-            Dim commonDoc As String
-            commonDoc = path.ToString
-            If commonDoc Is Nothing OrElse commonDoc.Trim = Nothing Then
+            Dim commonDesktop As String
+            commonDesktop = path.ToString
+            If commonDesktop Is Nothing OrElse commonDesktop.Trim = Nothing Then
                 hMkey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\User Shell Folders")
-                commonDoc = CStr(hMkey.GetValue("Common Desktop"))
+                commonDesktop = CStr(hMkey.GetValue("Common Desktop"))
                 hMkey.Close()
             End If
 
-            Debug.Print(commonDoc)
-            Return commonDoc
+            Debug.Print(commonDesktop)
+            Return commonDesktop
 
         Catch ex As Exception
             RaiseEvent PthErrorS("Error in: GetCommonDocumentsFolder: " & ex.Message, ex)
