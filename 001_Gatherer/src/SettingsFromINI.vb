@@ -63,11 +63,11 @@ Public Class SettingsFromINI
     End If
 
     ' Loops until the name is unique among registered bases; each clash rebuilds the candidate
-    ' from the original name with counter y, so with app.ini and app1.ini already registered the
+    ' from the original name and the counter, so with app.ini and app1.ini already registered the
     ' tries are app.ini, app1.ini, app2.ini; a name without a dot gets the number at the end.
-    Dim x As Boolean = True
+    Dim blnGo As Boolean = True
 
-    Dim y As Integer = 1
+    Dim intCounter As Integer = 1
     Dim strName As String = Name
     Do
       'check to see if there are any existing setbases
@@ -76,22 +76,22 @@ Public Class SettingsFromINI
           Debug.Print("Setttings base " & MySBase.Name)
           If MySBase.Name = strName Then
             If strName.IndexOf(".") > 0 Then
-              strName = IO.Path.GetFileNameWithoutExtension(Name) & y.ToString & IO.Path.GetExtension(Name)
+              strName = IO.Path.GetFileNameWithoutExtension(Name) & intCounter.ToString & IO.Path.GetExtension(Name)
             Else
-              strName = Name & y.ToString
+              strName = Name & intCounter.ToString
             End If
 
             Exit For
           ElseIf MySBase Is SetCol(SetCol.Count) Then
-            x = False
+            blnGo = False
           End If
         Next
       Else
-        x = False
+        blnGo = False
       End If
 
-      y += 1
-    Loop While x
+      intCounter += 1
+    Loop While blnGo
 
     Name = strName
     SetCol.Add(Me)
