@@ -168,8 +168,6 @@ Public Class Path
         ' is not checked for existence.
         Try
 
-            'STEP 1: Registry Check
-
             'Look in the registry first for a location
             kMonRootkey = SettingsBase.GetOlMonitorRegKey("\OlMonitor\FileLocations", Path.GetSettingsRoot, "Sunquest")
             If Not kMonRootkey Is Nothing Then
