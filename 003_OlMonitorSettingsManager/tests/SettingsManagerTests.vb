@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports Talrovan
 
 ''' <summary>
-''' One test per job of the Settings Manager, each driving the main window's own controls on settings
+''' One test per feature of the Settings Manager, each driving the main window's own controls on settings
 ''' set up here in both registry hives, in an OlMon.ini under a temporary common documents folder and
 ''' in .reg/.ini backup files; everything made is removed again in Dispose.
 ''' </summary>
@@ -136,6 +136,9 @@ Public Class SettingsManagerTests
         t.SetApartmentState(Threading.ApartmentState.STA)
         t.Start()
         Assert.True(t.Join(60000), "program did not close")
+        ' Mono posts the closing program's quit message to the thread that opened the first window,
+        ' this one; taken here, it cannot end the next test's dialogs at once.
+        Application.DoEvents()
     End Sub
 
     Private Shared Function RegValue(ByVal hive As RegistryKey, ByVal sKey As String, ByVal sName As String) As String
@@ -144,7 +147,7 @@ Public Class SettingsManagerTests
 #End Region
 
     <Fact>
-    Public Sub Job01_WindowOpensAndFirstStartUpgradesSettingsOnce()
+    Public Sub WindowOpensAndFirstStartUpgradesSettingsOnce()
         Settings.NeedUpgrade = True
         Settings.Save()
         Open()
@@ -155,7 +158,7 @@ Public Class SettingsManagerTests
     End Sub
 
     <Fact>
-    Public Sub Job02_LoadSettingsOpensEachLocationOnceAndNamesAMissingOne()
+    Public Sub LoadSettingsOpensEachLocationOnceAndNamesAMissingOne()
         File.Move(sIni, sIni & ".off")
         Open()
         F.cmdLoadSettings.PerformClick()
@@ -174,7 +177,7 @@ Public Class SettingsManagerTests
         Assert.Equal("", dlg.All)
     End Sub
     <Fact>
-    Public Sub Job03_OpenBackupFileOpensIniAndRegAndRefusesOtherTypes()
+    Public Sub OpenBackupFileOpensIniAndRegAndRefusesOtherTypes()
         WriteFile(sRoot & "/notes.txt", "x")
         Open()
         dlg.FileToOpen = sRoot & "/backup.reg"
@@ -203,7 +206,7 @@ Public Class SettingsManagerTests
     End Sub
 
     <Fact>
-    Public Sub Job04_SelectingShowsValueAndPlaceAndEditMarksItRed()
+    Public Sub SelectingShowsValueAndPlaceAndEditMarksItRed()
         Open()
         F.cmdLoadSettings.PerformClick()
         Dim n As TreeNode = SelectValue("HKCU", "Color")
@@ -221,7 +224,7 @@ Public Class SettingsManagerTests
     End Sub
 
     <Fact>
-    Public Sub Job05_CopyValueMarksTargetsAndCreatesAMissingBranch()
+    Public Sub CopyValueMarksTargetsAndCreatesAMissingBranch()
         Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor\Options", True).SetValue("Sub\Val", "s")
         Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor\User", True).SetValue("Sub\Size", "t")
         Open()
@@ -258,7 +261,7 @@ Public Class SettingsManagerTests
     End Sub
 
     <Fact>
-    Public Sub Job06_CopyWholeTabSaysNotImplementedForEachTarget()
+    Public Sub CopyWholeTabSaysNotImplementedForEachTarget()
         Open()
         F.cmdLoadSettings.PerformClick()
         ' Even after a value was selected, Apply takes the whole tab.
@@ -276,7 +279,7 @@ Public Class SettingsManagerTests
     End Sub
 
     <Fact>
-    Public Sub Job07_SaveAllWritesEachTabToItsOwnPlace()
+    Public Sub SaveAllWritesEachTabToItsOwnPlace()
         Open()
         F.cmdLoadSettings.PerformClick()
         dlg.FileToOpen = sRoot & "/backup.reg"
@@ -296,7 +299,7 @@ Public Class SettingsManagerTests
         Assert.Contains("Color = Gray", File.ReadAllText(sIni))
     End Sub
     <Fact>
-    Public Sub Job08_BackupToFolderWritesEachCheckedLocation()
+    Public Sub BackupToFolderWritesEachCheckedLocation()
         Settings.PathHistory = sRoot & ",," : Settings.Save()
         Directory.CreateDirectory(sRoot & "/data/logs") : Directory.CreateDirectory(sRoot & "/logs/old")
         Open()
@@ -330,7 +333,7 @@ Public Class SettingsManagerTests
     End Sub
 
     <Fact>
-    Public Sub Job09_BrowseFilesListsByMaskAndRestoresTheChosenBackup()
+    Public Sub BrowseFilesListsByMaskAndRestoresTheChosenBackup()
         WriteFile(sRoot & "/notes.txt", "x")
         WriteFile(sRoot & "/data.dat", "x")
         WriteFile(sRoot & "/old.ini", "[HKCUOlMonitorOptions]", "Color=Gold")
@@ -383,7 +386,7 @@ Public Class SettingsManagerTests
     End Sub
 
     <Fact>
-    Public Sub Job10_CloseTabDropsItsLocationFromCopyAndBackupLists()
+    Public Sub CloseTabDropsItsLocationFromCopyAndBackupLists()
         Open()
         F.cmdLoadSettings.PerformClick()
         Dim tp As TabPage = GetTab("INI")
@@ -408,7 +411,7 @@ Public Class SettingsManagerTests
     End Sub
 
     <Fact>
-    Public Sub Job11_BackallStartBacksUpAllThreeLocationsAndCloses()
+    Public Sub BackallStartBacksUpAllThreeLocationsAndCloses()
         Settings.LastPath = sRoot : Settings.Save()
         Registry.CurrentUser.OpenSubKey(KeyPath & "\OlMonitor\Options", True).SetValue("Path", "C:\OlMon ""x""")
         RunProgram("backall")
@@ -431,7 +434,7 @@ Public Class SettingsManagerTests
     End Sub
 
     <Fact>
-    Public Sub Job12_RestoreStartWritesTheBackupAndWarnsOfAMissingOne()
+    Public Sub RestoreStartWritesTheBackupAndWarnsOfAMissingOne()
         WriteFile(sRoot & "/old.ini", "[HKCUOlMonitorOptions]", "Color=Gold")
         Directory.CreateDirectory(sRoot & "/live")
         RunProgram("/r", sRoot & "/old.ini", sRoot & "/live/OlMon.ini")
@@ -444,7 +447,7 @@ Public Class SettingsManagerTests
     End Sub
 
     <Fact>
-    Public Sub Job13_HelpGoesToTheSystemTheFileLinkToExplorerAndExitCloses()
+    Public Sub HelpGoesToTheSystemTheFileLinkToExplorerAndExitCloses()
         ' This host has no handler for addresses, so Mono's shell start refuses Help.
         Open()
         Assert.Throws(Of ComponentModel.Win32Exception)(Sub() F.cmdHelp.PerformClick())
