@@ -311,7 +311,7 @@ Public Class BackupTabPage
                         Debug.Print(setter.Name)
                         If setter.Name = clbCopyKey.Items(i).ToString Then
                             setter.IsSelected = True
-                            If clbCopyKey.AccessibleName = 1 Then setter.Backup = True
+                            If clbCopyKey.AccessibleName = OlMonitorSettingsManager.ComboListTask.BackupSettings Then setter.Backup = True
                         End If
                     Next
                 Else
@@ -319,7 +319,7 @@ Public Class BackupTabPage
                         Debug.Print(setter.Name)
                         If setter.Name = clbCopyKey.Items(i).ToString Then
                             setter.IsSelected = False
-                            If clbCopyKey.AccessibleName = 1 Then setter.Backup = False
+                            If clbCopyKey.AccessibleName = OlMonitorSettingsManager.ComboListTask.BackupSettings Then setter.Backup = False
                         End If
                     Next
                 End If

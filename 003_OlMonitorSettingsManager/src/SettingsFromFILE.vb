@@ -39,7 +39,7 @@ Public Class SettingsFromFILE
     ''' <remarks>Automatically adds its self to the file overloaded Setcol</remarks>
     Public Sub New(Optional ByVal strFileLoc As String = "")
         ' Set Source 
-        Me.Source = 3
+        Me.Source = Locs.FILE
         'if nothing then do not do any file processing,keep this here in case they want to open up a blank
         ' one
         If strFileLoc = "" Then
@@ -317,7 +317,7 @@ Public Class SettingsFromFILE
                     Debug.Print("ND Tag: " & nd.Tag.ToString)
                     'cast the tag to a settings base
                     Dim tmpSB As SettingsBase = nd.Tag
-                    If tmpSB.Source = 3 Or tmpSB.Source = 2 Then
+                    If tmpSB.Source = Locs.FILE Or tmpSB.Source = Locs.INI Then
                         ' Do nothing in this instance
                     End If
 

@@ -161,7 +161,7 @@ Public Class TabPageFactory
                 End If
             Next
             .clbCopyKey.Visible = True
-            .clbCopyKey.AccessibleName = 1
+            .clbCopyKey.AccessibleName = OlMonitorSettingsManager.ComboListTask.BackupSettings
             AddHandler .clbCopyKey.MouseUp, AddressOf .clbCopyKey_MouseUp
             .clbCopyKey.Width = 400
 
@@ -316,7 +316,7 @@ Public Class TabPageFactory
             ' SettingsFromFILE and show its FileLocation as a clickable link. A failed cast is
             ' caught below.
             Select Case CU.Source
-                Case CStr(2)
+                Case CStr(SettingsBase.Locs.INI)
                     Dim fini As SettingsFromINI = CU
                     Debug.Print(fini.FileLocation)
                     Dim lLab As New ToolStripLabel
@@ -328,7 +328,7 @@ Public Class TabPageFactory
                     AddHandler lLab.Click, AddressOf STP.lblLinkClick
 
                     tStrip.Items.Add(lLab)
-                Case CStr(3)
+                Case CStr(SettingsBase.Locs.FILE)
                     Dim ffile As SettingsFromFILE = CU
                     Debug.Print(ffile.FileLocation)
                     Dim lLab As New ToolStripLabel
