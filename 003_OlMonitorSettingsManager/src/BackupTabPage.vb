@@ -88,8 +88,8 @@ Public Class BackupTabPage
             Debug.Print(nNode.TreeView.Parent.ToString)
             ' Relies on the tree sitting directly in a SplitterPanel of a SplitContainer; the path
             ' label is searched for in the container's second panel.
-            Dim tview As SplitterPanel = nNode.TreeView.Parent
-            Dim sCont As SplitContainer = tview.Parent
+            Dim sp As SplitterPanel = nNode.TreeView.Parent
+            Dim sCont As SplitContainer = sp.Parent
             If sCont Is Nothing Then
 
                 Exit Sub
@@ -210,17 +210,17 @@ Public Class BackupTabPage
     Public Function DrillDownToNode(ByVal Root As TreeNode, ByVal strSearch As String)
         Try
 
-            Dim myFof As Boolean
-            myFof = False
+            Dim bFound As Boolean
+            bFound = False
             ' InStr gives the match position, and any position other than zero counts as True.
-            If InStr(strSearch, Root.Text) And myFof = False Then Root.Expand()
+            If InStr(strSearch, Root.Text) And bFound = False Then Root.Expand()
             Dim nNode As TreeNode
 
             For Each nNode In Root.Nodes
                 If nNode.Tag IsNot Nothing AndAlso (strSearch & IO.Path.DirectorySeparatorChar).StartsWith(nNode.Tag & IO.Path.DirectorySeparatorChar) Then
-                    If myFof = False Then nNode.Expand()
+                    If bFound = False Then nNode.Expand()
                     If nNode.Tag = strSearch Then
-                        myFof = True
+                        bFound = True
                         ' Find looks nodes up by their Name key, the folder path that BeforeExpand
                         ' gives each node, across the whole tree and returns an array.
                         Dim fil() As TreeNode = mTree.Nodes.Find(nNode.Tag, True)
@@ -238,7 +238,7 @@ Public Class BackupTabPage
                 End If
 
             Next
-            If myFof = True Then
+            If bFound = True Then
                 Return Nothing
             End If
         Catch ex As Exception
@@ -271,22 +271,22 @@ Public Class BackupTabPage
     End Sub
     Public Sub ListBox1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         Try
-            Dim zzz As ListBox = sender
+            Dim lb As ListBox = sender
             ' The list box's Tag holds the tree view to search.
-            Dim root As TreeView = zzz.Tag
-            If zzz.SelectedItem Is Nothing Then
+            Dim root As TreeView = lb.Tag
+            If lb.SelectedItem Is Nothing Then
                 Exit Sub
             End If
-            Dim nZeroZero As String = zzz.SelectedItem.ToString
+            Dim sSearchFor As String = lb.SelectedItem.ToString
             Dim n As TreeNode
             ' Drilling down first loads the folders on the chosen path, so FindFileNode can reach
             ' the node.
             For Each n In root.Nodes
-                DrillDownToNode(n, nZeroZero)
+                DrillDownToNode(n, sSearchFor)
             Next
 
             ' If no node's Tag matches, this sets the selection to Nothing.
-            root.SelectedNode = FindFileNode(nZeroZero, root.Nodes)
+            root.SelectedNode = FindFileNode(sSearchFor, root.Nodes)
 
             root.Select()
         Catch ex As Exception
