@@ -140,14 +140,14 @@ Module INIAccess
     Public Sub INIDelete(ByVal INIPath As String, _
                     ByVal SectionName As String)
 
-        Dim LpFileName, lpDefault As String
-        LpFileName = vbNullString
-        lpDefault = vbNullString
+        Dim lpKeyName, lpString As String
+        lpKeyName = vbNullString
+        lpString = vbNullString
 
         ' Both variables are Nothing, so the key name is null and the API deletes the whole
         ' section.
-        WritePrivateProfileString(SectionName, LpFileName, _
-                                  lpDefault, INIPath)
+        WritePrivateProfileString(SectionName, lpKeyName, _
+                                  lpString, INIPath)
 
 
     End Sub
