@@ -1116,7 +1116,7 @@ Public Class OlMonitorSettingsManager
                     Next
                     ' The node becomes the list's Tag for ListView_AfterLabelEdit and
                     ' cmdLvApply.Tag for cmdLvApply_Click.
-                    .LV.Tag = CType(tn, Object)
+                    .LV.Tag = tn
                     selectedListView = .LV
                     .LV.Visible = True
                     cmdLvApply.Tag = tn

@@ -165,8 +165,7 @@ Public Class SettingsPanel
                 ' Untagged source nodes stay untagged.
                 If tn.Tag Is Nothing Then
                 Else
-                    Dim newsb As SettingsBase = sb
-                    newNode.Tag = newsb
+                    newNode.Tag = sb
                 End If
             Else
                 ' The returned node is discarded; RecurCreate adds the nodes into fnTn's subtree
@@ -244,8 +243,7 @@ Public Class SettingsPanel
                     ' As in MakeNode, a tagged source node yields a copy tagged with sb.
                     If pBase.Tag Is Nothing Then
                     Else
-                        Dim newsb As SettingsBase = sb
-                        newNode.Tag = newsb
+                        newNode.Tag = sb
                     End If
                     ' Restarting at tn, not at pBase, makes the next pass climb from the leaf
                     ' again and find the next missing level below newNode; once the copy is tn's
@@ -350,7 +348,7 @@ Public Class SettingsPanel
                         ' The second lookup passes the found node's Name as the third argument.
                         ' Both the first match and this one become targets, so ln may hold two
                         ' nodes per location.
-                        baseNode = mForm.FindNode(tnKey, sb.Tree.Nodes, CType(baseNode.Name, String))
+                        baseNode = mForm.FindNode(tnKey, sb.Tree.Nodes, baseNode.Name)
                         If baseNode Is Nothing Then
                             'The key was missing...
 
