@@ -55,7 +55,7 @@ Public Class ETreeView
     End Property
 
     ''' <summary>
-    ''' Set only through FolderNavHandler in the shown code, after a folder node is selected.
+    ''' Set only through FolderNavHandler, after a folder node is selected.
     ''' </summary>
     Private mCurrentFolder As String
     Public Property CurrentFolder() As String
