@@ -874,11 +874,11 @@ Public Class OlMonitorSettingsManager
     ''' </summary>
     Private Sub cmdLvApply_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLvApply.Click
         Try
-            Dim appTheseValues As New List(Of String)
+            Dim checkedLocations As New List(Of String)
             For y As Integer = 0 To clbCopyKey.Items.Count - 1
                 If clbCopyKey.GetItemCheckState(y) = CheckState.Checked Then
                     Debug.Print("Would apply the change to: " & clbCopyKey.Items(y).ToString)
-                    appTheseValues.Add(clbCopyKey.Items(y).ToString)
+                    checkedLocations.Add(clbCopyKey.Items(y).ToString)
                 End If
             Next
 
@@ -899,7 +899,7 @@ Public Class OlMonitorSettingsManager
                 If bFound Then
 
                     For Each set1 As SettingsBase In Settings
-                        If Not appTheseValues.IndexOf(set1.Name) < 0 Then
+                        If Not checkedLocations.IndexOf(set1.Name) < 0 Then
 
                             MsgBox("Entire tree of " & setf.Name & " would have been copied over to: " & set1.Name & vbNewLine & "Unfortunately this feature has not been implemented yet.", MsgBoxStyle.Information, MessageBoxButtons.OK)
                         End If
@@ -921,7 +921,7 @@ Public Class OlMonitorSettingsManager
             Dim strTrimName As String = tnApplyMe.Name.Substring(tnApplyMe.Name.IndexOf("\"))
             Dim tn As TreeNode
             For Each setf As SettingsBase In Settings
-                If Not appTheseValues.IndexOf(setf.Name) < 0 Then
+                If Not checkedLocations.IndexOf(setf.Name) < 0 Then
 
                     ' Each target contributes up to two nodes: the first match, and a second one
                     ' found by searching again while skipping the first match's Name.
