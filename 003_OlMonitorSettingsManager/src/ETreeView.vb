@@ -137,7 +137,7 @@ Public Class ETreeView
     Public Function DrillDownToNode(ByRef Root As TreeNode, ByVal strSearch As String)
         Dim ColLength As Integer
         Dim rNode As TreeNode
-        Dim Field As TreeNode
+        Dim nNode As TreeNode
         Dim bFound As Boolean
 
         ' InStr returns 0 when the root's text is absent, so a root that does not appear in the
@@ -154,36 +154,36 @@ Public Class ETreeView
 
             ' Expanding a child fires BeforeExpand, which puts its real subfolders in place before
             ' the recursion below reads them.
-            For Each Field In rNode.Nodes
-                If Field.Tag IsNot Nothing AndAlso (strSearch & IO.Path.DirectorySeparatorChar).StartsWith(Field.Tag & IO.Path.DirectorySeparatorChar) Then
+            For Each nNode In rNode.Nodes
+                If nNode.Tag IsNot Nothing AndAlso (strSearch & IO.Path.DirectorySeparatorChar).StartsWith(nNode.Tag & IO.Path.DirectorySeparatorChar) Then
                     If (Not bFound = True) Then
-                        Field.Expand()
+                        nNode.Expand()
                         treeV.Select()
-                        treeV.SelectedNode = Field
+                        treeV.SelectedNode = nNode
                     End If
 
-                    If Field.Tag = strSearch Then
+                    If nNode.Tag = strSearch Then
                         bFound = True
-                        Dim aFields() As TreeNode
-                        aFields = treeV.Nodes.Find(Field.Text, True)
+                        Dim fil() As TreeNode
+                        fil = treeV.Nodes.Find(nNode.Text, True)
 
-                        If (aFields Is Nothing) Then
+                        If (fil Is Nothing) Then
 
                         Else
-                            If aFields.Count > 0 Then
-                                treeV.SelectedNode = aFields(0)
+                            If fil.Count > 0 Then
+                                treeV.SelectedNode = fil(0)
                             End If
                         End If
 
                         Exit For
                     Else
-                        DrillDownToNode(Field, strSearch)
+                        DrillDownToNode(nNode, strSearch)
                     End If
                 Else
-                    Debug.Print("Searched for : " & Field.Text & " in " & strSearch)
+                    Debug.Print("Searched for : " & nNode.Text & " in " & strSearch)
                 End If
 
-            Next Field
+            Next nNode
             ' After rNode's children, the walk moves on to rNode's next sibling and ends when none
             ' is left.
             If Not rNode.NextNode Is Nothing Then
@@ -276,19 +276,19 @@ Public Class ETreeView
                 Exit Sub
             End If
 
-            Dim sRoot As TreeNode = e.Node
-            RaiseEvent ETreeMessage("Selected: " & sRoot.Text)
-            Dim sPathAgg As String = sRoot.Text
+            Dim nNode As TreeNode = e.Node
+            RaiseEvent ETreeMessage("Selected: " & nNode.Text)
+            Dim sPathAgg As String = nNode.Text
             Dim pNode As New TreeNode
 
             ' A drive root has no parent, so selecting it exits here without raising
             ' FolderNavigated.
-            If sRoot.Parent Is Nothing Then
+            If nNode.Parent Is Nothing Then
                 RaiseEvent ETreeMessage("Parent was nothing")
                 Exit Sub
             End If
 
-            pNode = sRoot.Parent
+            pNode = nNode.Parent
 
             If pNode Is Nothing Then
                 RaiseEvent ETreeMessage("pNode was nothing")
@@ -324,9 +324,9 @@ Public Class ETreeView
 
             ' The Tag holds the same path from DirectoryInfo.FullName, so this message shows both
             ' side by side.
-            RaiseEvent ETreeMessage("The derived path was: " & sPathAgg & " should also be in tag: " & sRoot.Tag.ToString)
-            RaiseEvent ETreeMessage(sRoot.TreeView.Parent.ToString)
-            RaiseEvent FolderNavigated(sPathAgg, sRoot)
+            RaiseEvent ETreeMessage("The derived path was: " & sPathAgg & " should also be in tag: " & nNode.Tag.ToString)
+            RaiseEvent ETreeMessage(nNode.TreeView.Parent.ToString)
+            RaiseEvent FolderNavigated(sPathAgg, nNode)
         Catch ex As Exception
             ' Uses the same "Access" filter as BeforeExpand.
             If ex.Message.Contains("Access") Then

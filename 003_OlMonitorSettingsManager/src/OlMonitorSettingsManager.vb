@@ -116,8 +116,8 @@ Public Class OlMonitorSettingsManager
         ' made, or Nothing once an exception has been reported through OSMError;
         ' OverWriteSettingsWithFile uses the returned object directly.
         Try
-            Dim TPCU As New TabPage
-            Dim TPINI As New TabPage
+            Dim TPLocation As New TabPage
+            Dim TPSettings As New TabPage
             Dim strTabName As String
             Dim setf1 As SettingsBase
 
@@ -126,35 +126,35 @@ Public Class OlMonitorSettingsManager
             ' "cu.reg", falling back to "INI" or "FILE" when no path is given.
             Select Case Base
                 Case (SettingsBase.Locs.HKCU)
-                    TPCU.Name = SettingsBase.Locs.HKCU.ToString
+                    TPLocation.Name = SettingsBase.Locs.HKCU.ToString
                     strTabName = SettingsBase.Locs.HKCU.ToString
-                    TPINI.ToolTipText = SettingsBase.Locs.HKCU.ToString
+                    TPSettings.ToolTipText = SettingsBase.Locs.HKCU.ToString
                     setf1 = New SettingsFromCU
                 Case (SettingsBase.Locs.HKLM)
-                    TPCU.Name = SettingsBase.Locs.HKLM.ToString
+                    TPLocation.Name = SettingsBase.Locs.HKLM.ToString
                     strTabName = SettingsBase.Locs.HKLM.ToString
-                    TPINI.ToolTipText = SettingsBase.Locs.HKLM.ToString
+                    TPSettings.ToolTipText = SettingsBase.Locs.HKLM.ToString
                     setf1 = New SettingsFromLM
                 Case (SettingsBase.Locs.INI)
                     If strFileLoc <> "" Then
-                        TPCU.Name = IO.Path.GetFileName(strFileLoc)
+                        TPLocation.Name = IO.Path.GetFileName(strFileLoc)
                         strTabName = IO.Path.GetFileName(strFileLoc)
-                        TPINI.ToolTipText = strFileLoc
+                        TPSettings.ToolTipText = strFileLoc
                     Else
-                        TPCU.Name = SettingsBase.Locs.INI.ToString
+                        TPLocation.Name = SettingsBase.Locs.INI.ToString
                         strTabName = SettingsBase.Locs.INI.ToString
-                        TPINI.ToolTipText = SettingsBase.Locs.INI.ToString
+                        TPSettings.ToolTipText = SettingsBase.Locs.INI.ToString
                     End If
                     setf1 = New SettingsFromINI(strFileLoc)
                 Case (SettingsBase.Locs.FILE)
                     If strFileLoc <> "" Then
-                        TPCU.Name = IO.Path.GetFileName(strFileLoc)
+                        TPLocation.Name = IO.Path.GetFileName(strFileLoc)
                         strTabName = IO.Path.GetFileName(strFileLoc)
-                        TPINI.ToolTipText = strFileLoc
+                        TPSettings.ToolTipText = strFileLoc
                     Else
-                        TPCU.Name = "FILE"
+                        TPLocation.Name = "FILE"
                         strTabName = "FILE"
-                        TPINI.ToolTipText = SettingsBase.Locs.FILE.ToString
+                        TPSettings.ToolTipText = SettingsBase.Locs.FILE.ToString
                     End If
                     setf1 = New SettingsFromFILE(strFileLoc)
 
@@ -180,7 +180,7 @@ Public Class OlMonitorSettingsManager
                 End If
             Next
             If Not bFound Then
-                TPINI = TabPageFactory.MakeSettingsTab(tb1, setf1, TabPageFactory.TabType.SettingsView, strTabName, Me)
+                TPSettings = TabPageFactory.MakeSettingsTab(tb1, setf1, TabPageFactory.TabType.SettingsView, strTabName, Me)
             Else
                 Debug.Print("Already have a tab named: " & strTabName)
                 sl1.Text = "Already have a tab named: " & strTabName
@@ -194,10 +194,10 @@ Public Class OlMonitorSettingsManager
                     End If
                 Next
             End If
-            ' TPINI is Nothing only when MakeSettingsTab returned Nothing; on a duplicate it still
+            ' TPSettings is Nothing only when MakeSettingsTab returned Nothing; on a duplicate it still
             ' holds the placeholder page created above, so that path counts as Found and reports
             ' the placeholder's tooltip.
-            If TPINI Is Nothing Then
+            If TPSettings Is Nothing Then
                 Dim strFile As String
                 ' strFile is the part of Name before the first backslash, e.g. "Root\Software\Key"
                 ' gives "Root"; when Name is Nothing it stays Nothing and the message ends after
@@ -212,7 +212,7 @@ Public Class OlMonitorSettingsManager
                 sl1.Text = sl1.Text & "  No settings found for location: " & strTabName & ":" & strFile
             Else
                 setf1.Found = True
-                sl1.Text = sl1.Text & "  " & TPINI.ToolTipText
+                sl1.Text = sl1.Text & "  " & TPSettings.ToolTipText
             End If
             Return setf1
         Catch Ex As Exception
@@ -1187,26 +1187,26 @@ Public Class OlMonitorSettingsManager
             Dim spl As SplitContainer = CType(sp.Parent, SplitContainer)
             If spl Is Nothing Then
             Else
-                Dim strPath2Label As Label
-                Dim strPath2Text As TextBox
+                Dim lblPath As Label
+                Dim txtSubFolder As TextBox
                 Dim lbpath As ListBox
                 ' Controls are found by Name in Panel2 of the enclosing SplitContainer; the text
                 ' box is placed at the label's right edge, 3 pixels above its top.
                 For Each C1 As Control In spl.Panel2.Controls
 
-                    If C1.Name = "lbPath" Then strPath2Label = CType(C1, Label)
-                    If C1.Name = "txtSubFolder" Then strPath2Text = CType(C1, TextBox)
+                    If C1.Name = "lbPath" Then lblPath = CType(C1, Label)
+                    If C1.Name = "txtSubFolder" Then txtSubFolder = CType(C1, TextBox)
                     If C1.Name = "cbPath" Then lbpath = CType(C1, ListBox)
 
                 Next
 
-                If strPath2Label Is Nothing Then
+                If lblPath Is Nothing Then
                 Else
-                    strPath2Label.Text = strPath & "\"
-                    strPath2Label.Update()
-                    strPath2Text.Left = strPath2Label.Left + strPath2Label.Width
-                    strPath2Text.Top = strPath2Label.Top - 3
-                    strPath2Text.BringToFront()
+                    lblPath.Text = strPath & "\"
+                    lblPath.Update()
+                    txtSubFolder.Left = lblPath.Left + lblPath.Width
+                    txtSubFolder.Top = lblPath.Top - 3
+                    txtSubFolder.BringToFront()
                 End If
             End If
 
