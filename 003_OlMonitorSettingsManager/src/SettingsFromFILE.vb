@@ -191,7 +191,7 @@ Public Class SettingsFromFILE
             For i As Integer = 0 To vFileList.Count - 1
                 Dim str As String = vFileList(i)
                 ' is the begining the static reg beginning ?
-                Dim strTmp As String = str.ToString
+                Dim strTmp As String = str
                 ' Key names ignore case (Mono writes them in lower case): a header in another case
                 ' is read as the section's own.
                 For Each ndSection As TreeNode In {ndRootCU, ndRootC, ndRootC1, ndRootC2, ndRootC3, ndRootC4, ndRootC5, ndRootLM, ndRoot, ndRoot1, ndRoot2, ndRoot3, ndRoot4, ndRoot5}

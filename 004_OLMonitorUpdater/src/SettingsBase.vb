@@ -648,10 +648,10 @@ Public Class SettingsBase
                         ' Binary and multi-string data have no text form here, so such a value is
                         ' left out rather than its whole key.
                         If TypeOf _RegSubKey.GetValue(KeyVal) Is Array Then Continue For
-                        treeNode.Nodes.Add(KeyVal.ToString)
+                        treeNode.Nodes.Add(KeyVal)
                         treeNode.Nodes(treeNode.Nodes.Count - 1).Tag = Me
-                        treeNode.Nodes(treeNode.Nodes.Count - 1).ToolTipText = _RegSubKey.GetValue(KeyVal.ToString)
-                        treeNode.Nodes(treeNode.Nodes.Count - 1).Name = _RegSubKey.ToString & "\" & KeyVal.ToString
+                        treeNode.Nodes(treeNode.Nodes.Count - 1).ToolTipText = _RegSubKey.GetValue(KeyVal)
+                        treeNode.Nodes(treeNode.Nodes.Count - 1).Name = _RegSubKey.ToString & "\" & KeyVal
                         treeNode.Nodes(treeNode.Nodes.Count - 1).SelectedImageKey = _RegSubKey.ToString
                     Next
                     _RegSubKey.Close()
